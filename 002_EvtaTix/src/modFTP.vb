@@ -84,7 +84,7 @@ Module modFTP
                     For Each myItem As String In ftpItems
                         ftpFileName = myItem
                         If InStr(ftpFileName, "wisdotapps.zip", CompareMethod.Text) > 0 Then
-                            zipLists.appZipList.Add(ftpFileName)
+                            zipLists.appZipList.Add(IO.Path.Combine(ftpPath, ftpFileName))
 
                         ElseIf for2018 Then
                             If InStr(ftpFileName, "2018") > 0 Then
