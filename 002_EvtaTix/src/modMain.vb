@@ -90,6 +90,19 @@ Module modMain
                 Call LoadDefaults()
                 cmdOptions.isUpdaterHold = Not myData2018.AutoUpdate Or Not myData2016.AutoUpdate
             End If
+            ' -Patch is applied as the Apply Patch button does, and -ExtractPath is where the
+            ' selected versions extract in this run. -? leaves both Nothing.
+            If Not String.IsNullOrEmpty(cmdOptions.patchPath) Then
+                Dim patchMsg As String = ApplyPatch(cmdOptions.patchPath)
+                If patchMsg.Length > 0 Then
+                    splash.Dispose()
+                    Return patchMsg
+                End If
+            End If
+            If Not String.IsNullOrEmpty(cmdOptions.extractPath) Then
+                If myData2016.IsSelectedCivil3DVersion Then myData2016.ExtractPath = cmdOptions.extractPath
+                If myData2018.IsSelectedCivil3DVersion Then myData2018.ExtractPath = cmdOptions.extractPath
+            End If
 
             ' Admin mode applies if it was requested, if the process is already elevated, or if it
             ' could be elevated.
