@@ -31,15 +31,15 @@ Public Class clsDalnoLio_Civil3D_Bundle
         Dim sourceINI As String
 
         myBundleVersion = VersionYear
-        myBundlePath = IO.Path.Combine(BUNDLE_FOLDER, bundleName & ".bundle")
-        myBundleDisabledPath = IO.Path.Combine(BUNDLE_FOLDER, bundleName & ".disabled_bundle")
+        myBundlePath = BUNDLE_FOLDER & "\" & bundleName & ".bundle"
+        myBundleDisabledPath = BUNDLE_FOLDER & "\" & bundleName & ".disabled_bundle"
 
         If VersionYear = 2016 Then
-            sourcePath = IO.Path.Combine(sourceRoot, "c3d2016_Setup\ProgramData\Autodesk\ApplicationPlugins\" & bundleName & ".bundle")
-            sourceINI = IO.Path.Combine(sourcePath, "Contents\Resources\deploywiconfig16.ini")
+            sourcePath = sourceRoot & "\c3d2016_Setup\ProgramData\Autodesk\ApplicationPlugins\" & bundleName & ".bundle"
+            sourceINI = sourcePath & "\Contents\Resources\deploywiconfig16.ini"
         Else
-            sourcePath = IO.Path.Combine(sourceRoot, "C3D2018_Local\C3D2018_bundle\" & bundleName & ".bundle")
-            sourceINI = IO.Path.Combine(sourcePath, "Contents\Resources\deploywiconfig.ini")
+            sourcePath = sourceRoot & "\C3D2018_Local\C3D2018_bundle\" & bundleName & ".bundle"
+            sourceINI = sourcePath & "\Contents\Resources\deploywiconfig.ini"
         End If
 
         myBundleSourcePath = GetSetting(clsDalnoLio_Civil3D.DALNOLIO_CIVIL3D_SETTINGS, BundleSettingsSection, "BundleSourcePath", sourcePath)
