@@ -155,6 +155,9 @@ Public Class frmExpress
 
 			End If
 		End With
+		' Saves the selections and hands the version data back to the configurations, whose
+		' download settings the deploy saves.
+		SaveDefaults()
 
 		' Progress is reported through these shared references, so they must be set before
 		' PerformDownload.
