@@ -20,6 +20,8 @@ Public Class Scratch
     Public ReadOnly ExtraEnvironment As New Dictionary(Of String, String)
     ''' <summary>Runs the programs as the unprivileged user "nobody".</summary>
     Public AsNobody As Boolean
+    ''' <summary>The Mono that runs the programs.</summary>
+    Public Host As String = "mono"
 
     Public Sub New()
         Root = Path.Combine(Path.GetTempPath(), "dalnolio-" & Guid.NewGuid().ToString("N"))
@@ -65,11 +67,11 @@ Public Class Scratch
 
     Public Function Start(program As String, ParamArray args() As String) As Process
         Dim programPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, program)
-        Dim command As String = "mono"
+        Dim command As String = Host
         Dim arguments As String = Quote(programPath) & " " & String.Join(" ", args.Select(AddressOf Quote))
         If AsNobody Then
             Process.Start("chmod", "-R a+rwx """ & Root & """").WaitForExit()
-            arguments = "--reuid=65534 --regid=65534 --clear-groups mono " & arguments
+            arguments = "--reuid=65534 --regid=65534 --clear-groups " & Quote(Host) & " " & arguments
             command = "setpriv"
         End If
         Dim info As New ProcessStartInfo(command, arguments) With {
