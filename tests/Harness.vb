@@ -70,6 +70,12 @@ Public Class Scratch
         Dim command As String = Host
         Dim arguments As String = Quote(programPath) & " " & String.Join(" ", args.Select(AddressOf Quote))
         If AsNobody Then
+            ' nobody may not read the display's key where it is, so it gets a copy.
+            Dim displayKey As String = System.Environment.GetEnvironmentVariable("XAUTHORITY")
+            If File.Exists(displayKey) Then
+                ExtraEnvironment("XAUTHORITY") = Path.Combine(Root, "Xauthority")
+                File.Copy(displayKey, ExtraEnvironment("XAUTHORITY"), True)
+            End If
             Process.Start("chmod", "-R a+rwx """ & Root & """").WaitForExit()
             arguments = "--reuid=65534 --regid=65534 --clear-groups " & Quote(Host) & " " & arguments
             command = "setpriv"

@@ -1,11 +1,12 @@
 #!/usr/bin/env bash
 # The project's test command (run it on a display: xvfb-run -a bash tests/run.sh).
 # Builds the kernel32 stand-in and both programs, then runs the tests under Mono with the
-# stand-in preloaded and a scratch HOME, so the saved settings of a run never touch the user's.
+# stand-in preloaded and a scratch HOME and TEMP, so the saved settings of a run never touch the
+# user's.
 set -euo pipefail
 cd "$(dirname "$0")/.."
 gcc -shared -fPIC -O2 -o stubs/libkernel32_profile.so stubs/kernel32_profile.c
 dotnet build DalnoLio.slnx
 home=$(mktemp -d)
 trap 'rm -rf "$home"' EXIT
-LD_PRELOAD="$PWD/stubs/libkernel32_profile.so" HOME="$home" dotnet test DalnoLio.slnx --no-build
+LD_PRELOAD="$PWD/stubs/libkernel32_profile.so" HOME="$home" TEMP="$home" dotnet test DalnoLio.slnx --no-build
