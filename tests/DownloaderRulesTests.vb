@@ -208,14 +208,8 @@ Public Class DownloaderRulesTests
     <Fact>
     Sub UpToDateVersionIsSkippedUnlessForced()
         Dim s As New Scratch
-        Dim folder As String = s.Folder("server")
-        ServerFolder.Fill(folder, 2018)
-        Using server As New HttpFolderServer(folder)
-            s.InstallCivil3D(2018)
-            s.PlaceUpdater()
-            Dim extract As String = s.Folder("extract")
-            Scratch.PrepareScript(Path.Combine(extract, SCRIPT_2018))
-            s.SaveSettings(Scratch.SETTINGS_2018 & "ftpPath|" & server.Url, Scratch.SETTINGS_2018 & "ExtractPath|" & extract)
+        Using server As New HttpFolderServer(StandardsFolder(s))
+            s.PrepareDeploy(server.Url)
             Scratch.MakeFile(s.Lit("C:\ProgramData\Autodesk\ApplicationPlugins\DalnoLio2018A.bundle\Contents\Resources\deploywiconfig.ini"),
                              "[LAST_UPDATE]" & vbCrLf & "Date=" & ServerFolder.SERVER_DATE & vbCrLf)
             s.Run(Scratch.DOWNLOADER, "-Version=2018", "-Automatic")

@@ -6,31 +6,11 @@ Public Class DownloaderTests
     Private Const SETTINGS As String = "DALNOLIO CIVIL 3D SETTINGS|Settings|"
     Private Const STANDARD_FILE As String = "Stnd/readme.txt"
 
-    ''' <summary>
-    ''' Civil 3D 2018 installed, the updater in place, and the saved server folder and extract folder
-    ''' pointing at the server and at a scratch folder, where the install script is made ready.
-    ''' </summary>
-    Private Shared Function Prepare(s As Scratch, ftpPath As String, Optional saveExtractPath As Boolean = True) As String
-        s.InstallCivil3D(2018)
-        s.PlaceUpdater()
-        Dim extract As String = s.Folder("extract")
-        Scratch.PrepareScript(Path.Combine(extract, "DalnoLio_C3D_2018_Install.bat"))
-        s.SaveSettings(Scratch.SETTINGS_2018 & "ftpPath|" & ftpPath,
-                       Scratch.SETTINGS_2018 & "ExtractPath|" & If(saveExtractPath, extract, "C:\DalnoLio\Downloads\C3D 2018"))
-        Return extract
-    End Function
-
-    Private Shared Function ServeStandards(s As Scratch) As HttpFolderServer
-        Dim folder As String = s.Folder("server")
-        ServerFolder.Fill(folder, 2018)
-        Return New HttpFolderServer(folder)
-    End Function
-
     <Fact>
     Sub D1_StartShowsVersionsStatusAndBundleLine()
         Dim s As New Scratch
-        Using server As HttpFolderServer = ServeStandards(s)
-            Prepare(s, server.Url)
+        Using server As New HttpFolderServer(StandardsFolder(s))
+            s.PrepareDeploy(server.Url)
             s.SaveSettings(SETTINGS & "IsCivil3D2018|True")
             Directory.CreateDirectory(s.Lit("C:\ProgramData\Autodesk\ApplicationPlugins\DalnoLio2016A.disabled_bundle"))
             Dim shown As Dictionary(Of String, String) = s.Probe()
@@ -71,8 +51,8 @@ Public Class DownloaderTests
     <Fact>
     Sub D2_DeployDownloadsUnzipsSavesAndStartsTheInstallScript()
         Dim s As New Scratch
-        Using server As HttpFolderServer = ServeStandards(s)
-            Dim extract As String = Prepare(s, server.Url)
+        Using server As New HttpFolderServer(StandardsFolder(s))
+            Dim extract As String = s.PrepareDeploy(server.Url)
             s.SaveSettings(SETTINGS & "IsCivil3D2018|True")
             s.ExtraEnvironment("PROBE_CLICK") = "btnOK"
             Dim shown As Dictionary(Of String, String) = s.Probe()
@@ -93,10 +73,8 @@ Public Class DownloaderTests
     <Fact>
     Sub D2_DeployFromFtpFolderBringsBothZips()
         Dim s As New Scratch
-        Dim folder As String = s.Folder("server")
-        ServerFolder.Fill(folder, 2018)
-        Using server As New FtpFolderServer(folder)
-            Dim extract As String = Prepare(s, server.Url)
+        Using server As New FtpFolderServer(StandardsFolder(s))
+            Dim extract As String = s.PrepareDeploy(server.Url)
             s.Run(Scratch.DOWNLOADER, "-Version=2018", "-Automatic")
             Assert.Equal(0, s.LastExitCode)
             Assert.True(File.Exists(Path.Combine(extract, STANDARD_FILE)))
@@ -107,8 +85,8 @@ Public Class DownloaderTests
     <Fact>
     Sub D3_CommandLineDeploysWithoutClickAndAWaitingUpdateMakesTheNextStartAutomatic()
         Dim s As New Scratch
-        Using server As HttpFolderServer = ServeStandards(s)
-            Dim extract As String = Prepare(s, server.Url)
+        Using server As New HttpFolderServer(StandardsFolder(s))
+            Dim extract As String = s.PrepareDeploy(server.Url)
             Directory.CreateDirectory(Path.Combine(s.LocalAppData, "Autodesk\C3D 2018"))
             Directory.CreateDirectory(Path.Combine(s.AppData, "Autodesk\C3D 2018"))
             s.Run(Scratch.DOWNLOADER, "-Version=2018", "-Automatic", "-Silent")
@@ -173,8 +151,8 @@ Public Class DownloaderTests
     <Fact>
     Sub D8_ExtractPathSwitchIsWhereTheDownloadGoes()
         Dim s As New Scratch
-        Using server As HttpFolderServer = ServeStandards(s)
-            Dim extract As String = Prepare(s, server.Url, saveExtractPath:=False)
+        Using server As New HttpFolderServer(StandardsFolder(s))
+            Dim extract As String = s.PrepareDeploy(server.Url, saveExtractPath:=False)
             s.Run(Scratch.DOWNLOADER, "-Version=2018", "-Automatic", "-ExtractPath=" & extract)
             Assert.Equal(0, s.LastExitCode)
             Assert.True(File.Exists(Path.Combine(extract, STANDARD_FILE)))

@@ -65,6 +65,20 @@ Public Class Scratch
         Process.Start("chmod", "+x """ & scriptPath & """").WaitForExit()
     End Sub
 
+    ''' <summary>
+    ''' Civil 3D 2018 installed, the updater in place, and the saved server folder and extract folder
+    ''' pointing at the server and at a scratch folder, where the install script is made ready.
+    ''' </summary>
+    Public Function PrepareDeploy(ftpPath As String, Optional saveExtractPath As Boolean = True) As String
+        InstallCivil3D(2018)
+        PlaceUpdater()
+        Dim extract As String = Folder("extract")
+        PrepareScript(Path.Combine(extract, "DalnoLio_C3D_2018_Install.bat"))
+        SaveSettings(SETTINGS_2018 & "ftpPath|" & ftpPath,
+                     SETTINGS_2018 & "ExtractPath|" & If(saveExtractPath, extract, "C:\DalnoLio\Downloads\C3D 2018"))
+        Return extract
+    End Function
+
     Public Function Start(program As String, ParamArray args() As String) As Process
         Dim programPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, program)
         Dim command As String = Host
@@ -139,21 +153,22 @@ Public Module ServerFolder
     Public Const SERVER_DATE As String = "12/01/2026"
 
     ''' <summary>
-    ''' Writes the standards zip of the year (a Stnd folder with one file), the apps zip (Apps with
-    ''' the updater) and the year's date file into the folder.
+    ''' The scratch's server folder with the 2018 standards zip (a Stnd folder with one file), the
+    ''' apps zip (Apps with the updater) and the date file.
     ''' </summary>
-    Public Sub Fill(folder As String, year As Integer, Optional standardsZip As String = Nothing)
-        Directory.CreateDirectory(folder)
+    Public Function StandardsFolder(s As Scratch) As String
+        Dim folder As String = s.Folder("server")
         Using zip As New ZipFile
-            zip.AddEntry("Stnd/readme.txt", "standards " & year)
-            zip.Save(Path.Combine(folder, If(standardsZip, "WisDOTC3D" & year & ".zip")))
+            zip.AddEntry("Stnd/readme.txt", "standards 2018")
+            zip.Save(Path.Combine(folder, "WisDOTC3D2018.zip"))
         End Using
         Using zip As New ZipFile
             zip.AddEntry("Apps/DalnoLio Civil 3D Updater.exe", "updater")
             zip.Save(Path.Combine(folder, "wisdotapps.zip"))
         End Using
-        File.WriteAllText(Path.Combine(folder, "update" & year & ".txt"), SERVER_DATE & vbCrLf)
-    End Sub
+        File.WriteAllText(Path.Combine(folder, "update2018.txt"), SERVER_DATE & vbCrLf)
+        Return folder
+    End Function
 
     Public Function FreePort() As Integer
         Dim listener As New TcpListener(IPAddress.Loopback, 0)

@@ -8,5 +8,6 @@ cd "$(dirname "$0")/.."
 gcc -shared -fPIC -O2 -o stubs/libkernel32_profile.so stubs/kernel32_profile.c
 dotnet build DalnoLio.slnx
 home=$(mktemp -d)
+chmod a+rx "$home"   # TEMP holds the scratch folders, which a test's run as nobody must reach
 trap 'rm -rf "$home"' EXIT
 LD_PRELOAD="$PWD/stubs/libkernel32_profile.so" HOME="$home" TEMP="$home" dotnet test DalnoLio.slnx --no-build
