@@ -30,7 +30,7 @@ Public Class DownloaderTests
         ' Mono names another process after its host, so the copies run on a host named like the program.
         Dim host As String = Path.Combine(s.Bin, "DalnoLio Civil 3D Downloader")
         File.Copy("/usr/bin/mono", host)
-        Process.Start("chmod", "+x """ & host & """").WaitForExit()
+        Scratch.MakeExecutable(host)
         s.Host = host
         Dim first As Process = s.Start(Scratch.DOWNLOADER), second As Process = Nothing
         Try
@@ -170,7 +170,7 @@ Public Class DownloaderTests
         Dim opened As String = Path.Combine(s.Root, "opened.txt")
         Dim opener As String = Scratch.MakeFile(Path.Combine(s.Bin, "http:", "standards.example", "Content/c3d/c3d-vrsn/18/18-what-new.htm"),
                                                 "#!/bin/sh" & vbLf & "echo 2018 > """ & opened & """" & vbLf)
-        Process.Start("chmod", "+x """ & opener & """").WaitForExit()
+        Scratch.MakeExecutable(opener)
         s.ExtraEnvironment("PROBE_CLICK") = "btnWhatsNew"
         s.Probe()
         Assert.Equal("2018", File.ReadAllText(opened).Trim())

@@ -56,13 +56,16 @@ Public Class Scratch
         MakeFile(Path.Combine(Lit("C:\DalnoLio\Downloads\C3D Apps\Apps"), "DalnoLio Civil 3D Updater.exe"))
     End Sub
 
+    Public Shared Sub MakeExecutable(filePath As String)
+        Process.Start("chmod", "+x """ & filePath & """").WaitForExit()
+    End Sub
+
     ''' <summary>
     ''' A .bat cannot be run here, so the install script is made beforehand as an executable file:
     ''' the program rewrites it in place and its start then goes through.
     ''' </summary>
     Public Shared Sub PrepareScript(scriptPath As String)
-        MakeFile(scriptPath, "")
-        Process.Start("chmod", "+x """ & scriptPath & """").WaitForExit()
+        MakeExecutable(MakeFile(scriptPath, ""))
     End Sub
 
     ''' <summary>
