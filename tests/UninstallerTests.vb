@@ -6,9 +6,12 @@ Public Class UninstallerTests
     Sub U1_StartWithoutSwitchRemovesDesktopShortcutAndExits()
         Dim s As New Scratch
         Dim shortcut As String = Scratch.MakeFile(Path.Combine(s.Home, "Desktop", "Civil 3D 2018 DalnoLio.lnk"))
+        ' Mono names no common desktop folder, so the common desktop's shortcut is the working folder's.
+        Dim commonShortcut As String = Scratch.MakeFile(Path.Combine(s.Work, "Civil 3D 2018 DalnoLio.lnk"))
         s.Run(Scratch.UNINSTALLER)
         Assert.Equal(0, s.LastExitCode)
         Assert.False(File.Exists(shortcut))
+        Assert.False(File.Exists(commonShortcut))
     End Sub
 
     <Fact>
@@ -64,5 +67,36 @@ Public Class UninstallerTests
         Assert.All(removed, Sub(folder) Assert.False(Directory.Exists(folder), folder))
         Assert.All(looseFiles, Sub(looseFile) Assert.False(File.Exists(looseFile), looseFile))
         Assert.All(kept, Sub(keptFile) Assert.True(File.Exists(keptFile), keptFile))
+    End Sub
+
+    <Fact>
+    Sub DeleteFilesFromFolder_KeepsAnExcludedFolderTwoLevelsDown()
+        Dim s As New Scratch
+        Dim excluded As String = Path.Combine(s.Root, "Stnd", "C3D2018", "Keep")
+        Dim kept As String = Scratch.MakeFile(Path.Combine(excluded, "kept.txt"))
+        Dim removed As String = Scratch.MakeFile(Path.Combine(s.Root, "Stnd", "C3D2018", "removed.txt"))
+        Using files As New RenlaTo.clsFilesAndFolders
+            Assert.True(files.DeleteFilesFromFolder(Path.Combine(s.Root, "Stnd"), True, True, New List(Of String) From {excluded}))
+        End Using
+        Assert.True(File.Exists(kept))
+        Assert.False(File.Exists(removed))
+    End Sub
+
+    <Fact>
+    Sub Configuration2018_ReadsTheServerDateFromItsDefaultPath()
+        Dim s As Scratch = InProcess.Enter()
+        Scratch.MakeFile(s.Lit("N:\PDS\C3D\Stnd\c3d2018_Server\update2018.date"), ServerFolder.SERVER_DATE)
+        Using config As New RenlaTo.clsDalnoLio_Civil3D2018_Configuration
+            Assert.Equal(CDate(ServerFolder.SERVER_DATE), config.LatestUpdateServer)
+        End Using
+    End Sub
+
+    <Fact>
+    Sub CreateInstallScriptOld_QuotesAnIniPathWithSpaces()
+        Dim script As String = Path.Combine(New Scratch().Root, "install.bat")
+        Using scripts As New RenlaTo.clsScriptFile
+            Assert.True(scripts.CreateInstallScriptOld(script, "dalnolio2016.c3d.msi", "C:\Users\Jo Smith\wiconfigswitch.ini"))
+        End Using
+        Assert.Contains("copy ""C:\Users\Jo Smith\wiconfigswitch.ini"" C:\ProgramData\", File.ReadAllText(script))
     End Sub
 End Class

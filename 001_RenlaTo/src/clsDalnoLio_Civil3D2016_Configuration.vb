@@ -511,10 +511,14 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & System.IO.File.GetLastWriteTime(SourcePath).ToString)
                         If IsDateNewer((System.IO.File.GetLastWriteTime(TargetPath)),
                                           (System.IO.File.GetLastWriteTime(SourcePath))) Then
-                           System.IO.File.Copy(SourcePath, TargetPath, True)
-                           returnValue = returnValue + 1
-                           fileCopy = fileCopy + 1
-                           myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = True, file copied")
+                           Try
+                              System.IO.File.Copy(SourcePath, TargetPath, True)
+                              returnValue = returnValue + 1
+                              fileCopy = fileCopy + 1
+                              myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = True, file copied")
+                           Catch ex As Exception
+                              myLog.WriteError(ex.Message, "", "")
+                           End Try
                         Else
                            myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = False, file not copied")
                         End If
@@ -594,7 +598,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
 
       pBar.Minimum = 0
       ' The extra four steps cover the clean-up calls after the section loop.
-      pBar.Maximum = ConfigIni.SectionNames.Count + 4
+      pBar.Maximum = ConfigIni.Count + 4
       pBar.Value = 0
 
       sectionCount = 0
@@ -744,7 +748,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
          For number = lowerBound To UBound(inFoldernames)
             GetFolderFromPath(inFoldernames(number))
             SetFolderReadAccess(inFoldernames(number), False)
-            DeleteFolder(inFoldernames(number))
+            If Not DeleteFolder(inFoldernames(number)) Then Return False
          Next number
          Return True
 
@@ -1270,7 +1274,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
                   ' Example: with UpdatePath "D:\Stnd", a source "N:\PDS\C3D\Stnd/Support" becomes
                   ' "D:\Stnd\Support" after this and the slash swap below.
                   If InStr(NewSection.SourcePath, DALNOLIO_UPDATE_PATH, CompareMethod.Text) > 0 Then
-                     NewSection.SourcePath = Replace(NewSection.SourcePath, DALNOLIO_UPDATE_PATH, UpdatePath)
+                     NewSection.SourcePath = Replace(NewSection.SourcePath, DALNOLIO_UPDATE_PATH, UpdatePath, Compare:=CompareMethod.Text)
                   End If
                   NewSection.SourcePath = Replace(NewSection.SourcePath, "/", "\")
                   NewSection.SourceFullPath = NewSection.SourcePath
@@ -1573,16 +1577,16 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
                      ' check the dates against the ini file
                      myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "---> Last update date in ini file used for date comparison")
                      myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Last ini update date:" & NewerThan.ToString)
-                     myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & IO.File.GetLastWriteTime(filename).ToString)
+                     myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & IO.File.GetLastWriteTime(inFilenames(number)).ToString)
                      updateFile = IsDateNewer(NewerThan,
-                                          IO.File.GetLastWriteTime(filename))
+                                          IO.File.GetLastWriteTime(inFilenames(number)))
                   Else
                      ' check the dates between the files
                      myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "---> Source and Target file modification dates used for date comparison")
                      myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Target file last update date:" & File.GetLastWriteTime(copyFilename).ToString)
-                     myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & File.GetLastWriteTime(filename).ToString)
+                     myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & File.GetLastWriteTime(inFilenames(number)).ToString)
                      updateFile = IsDateNewer((File.GetLastWriteTime(copyFilename)),
-                                          (File.GetLastWriteTime(filename)))
+                                          (File.GetLastWriteTime(inFilenames(number))))
                   End If
 
                   If updateFile Then
@@ -1659,10 +1663,10 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
 
    End Function
    ''' <summary>
-   ''' True only when dateOld is strictly later than dateNew; equal dates give False.
+   ''' True only when dateNew is strictly later than dateOld; equal dates give False.
    ''' </summary>
    Private Function IsDateNewer(ByVal dateOld As Date, ByVal dateNew As Date) As Boolean
-      Return (Date.Compare(dateOld, dateNew) > 0)
+      Return (Date.Compare(dateNew, dateOld) > 0)
    End Function
 
    ''' <summary>

@@ -19,7 +19,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
     Private Const WHATS_NEW_DOC_DEFAULT As String = "N:\PDS\C3D\Stnd\C3D2018_Local\C3D2018_bundle\DalnoLio2018A.bundle\Contents\Resources\c3d18-Whatsnew.pdf"
 
     Private Const LOG_FILENAME As String = "DalnoLio Civil 3D Updater - 2018.log"
-    Private Const SERVER_DATE_TOKEN = "N: \PDS\C3D\Stnd\c3d2018_Server\update2018.date"
+    Private Const SERVER_DATE_TOKEN = "N:\PDS\C3D\Stnd\c3d2018_Server\update2018.date"
 
     Private Const DEPLOYMENT_INI = "C:\ProgramData\Autodesk\ApplicationPlugins\DalnoLio2018A.bundle\Contents\Resources\deploywiconfig.ini"
     Private Const DALNOLIO_UPDATE_PATH As String = "N:\PDS\C3D\Stnd"
@@ -554,16 +554,18 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
                                 If filesCopied Then
 
-                                    ' An exception from this copy is not caught in this method. It
-                                    ' ends the section loop, and UpdatesInstall reports the run as
-                                    ' failed. The copy in the branch below logs its error and
-                                    ' moves on to the next section.
-                                    IO.File.Copy(sourcePathName, targetFolder, True)
-                                    fileFolderCount += 1
-                                    iOverallCount += 1
+                                    ' Like the copy in the branch below, a failed copy is logged
+                                    ' and the loop moves on to the next section.
+                                    Try
+                                        IO.File.Copy(sourcePathName, targetFolder, True)
+                                        fileFolderCount += 1
+                                        iOverallCount += 1
 
 
-                                    myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = True, file copied")
+                                        myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = True, file copied")
+                                    Catch ex As Exception
+                                        myLog.WriteError(ex.Message, "", "")
+                                    End Try
                                 Else
                                     myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = False, file not copied")
 
@@ -669,7 +671,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
         pBar.Minimum = 0
         ' The four extra steps cover the disabled-bundle, bundle, settings and profile removal
         ' that follow the section loop.
-        pBar.Maximum = ConfigSectionsRemove.SectionNames.Count + 4
+        pBar.Maximum = ConfigSectionsRemove.Count + 4
         pBar.Value = 0
 
         intCounter = 0
@@ -847,8 +849,9 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                 Call GetFolderFromPath(arrayFolders(intCount))
                 Call SetFolderReadAccess(arrayFolders(intCount), False)
 
-                ' Only files are deleted, at every level. The folders themselves stay in place.
-                Call DeleteFolder(arrayFolders(intCount))
+                ' Only files are deleted, at every level. The folders themselves stay in place. A
+                ' failure below stops the walk as one at this level does.
+                If Not DeleteFolder(arrayFolders(intCount)) Then Return False
 
             Next
 
@@ -1505,22 +1508,22 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "---> Last update date in ini file used for date comparison")
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Last ini update date:" + NewerThan.ToString)
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" + _
-                                        IO.File.GetLastWriteTime(relativeInPath).ToString)
+                                        IO.File.GetLastWriteTime(arrayFiles(instance)).ToString)
 
 
                         blnFileCopied = IsDateNewer(NewerThan, _
-                                                    IO.File.GetLastWriteTime(relativeInPath))
+                                                    IO.File.GetLastWriteTime(arrayFiles(instance)))
 
 
                     Else
 
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "---> Source and Target file modification dates used for date comparison")
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Target file last update date:" + IO.File.GetLastWriteTime(relativeToPath).ToString)
-                        myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" + IO.File.GetLastWriteTime(relativeInPath).ToString)
+                        myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" + IO.File.GetLastWriteTime(arrayFiles(instance)).ToString)
 
 
                         blnFileCopied = IsDateNewer(IO.File.GetLastWriteTime(relativeToPath), _
-                                                IO.File.GetLastWriteTime(relativeInPath))
+                                                IO.File.GetLastWriteTime(arrayFiles(instance)))
 
                     End If
 
@@ -1630,9 +1633,9 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
     Private Function IsDateNewer(ByVal dateOld As Date, _
                                  ByVal dateNew As Date) As Boolean
 
-        ' This is a strict comparison. Equal times return False, so a file whose times match is
-        ' not copied.
-        Return (dateOld > dateNew)
+        ' True when dateNew is strictly later. Equal times return False, so a file whose times
+        ' match is not copied.
+        Return (dateNew > dateOld)
 
     End Function
 

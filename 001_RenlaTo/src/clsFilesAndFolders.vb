@@ -92,12 +92,12 @@ Public Class clsFilesAndFolders
                     SetFileReadOnly(System.IO.Path.Combine(outPath, tVar), False)
                 End If
                 If (hasNewName) Then
-                    ' The match tests only the name without its extension, so an extension
-                    ' containing oldName does not trigger a rename.
+                    ' The match and the replacement touch only the name without its extension,
+                    ' so neither the folder part nor the extension is renamed.
                     tVar = GetBaseName(filesArray(i))
                     If (tVar.Contains(oldName)) Then
                         tVar = System.IO.Path.Combine(outPath, GetFolderFromPath(filesArray(i)))
-                        noName = tVar.Replace(oldName, newName)
+                        noName = System.IO.Path.Combine(outPath, GetBaseName(filesArray(i)).Replace(oldName, newName) & GetExtension(filesArray(i)))
                         ' The file is first copied under its original name, then moved. File.Move
                         ' throws if the target name already exists, and the Catch below then ends
                         ' the whole copy with False.
@@ -118,9 +118,8 @@ Public Class clsFilesAndFolders
                     System.IO.Directory.Move(noName, newFolderName)
                 End If
                 ' tVar holds the renamed name here, so the contents go into the renamed folder.
-                ' The nested result is ignored, and nested levels always make files writable
-                ' whatever the caller passed.
-                CopyFolder(foldersArray(i), System.IO.Path.Combine(outPath, tVar), oldName, newName, True)
+                ' A failed nested copy ends this level with False as well.
+                If Not CopyFolder(foldersArray(i), System.IO.Path.Combine(outPath, tVar), oldName, newName, MakeWritable) Then Exit Function
             Next
             CopyFolder = True
             Exit Function
@@ -158,7 +157,7 @@ Public Class clsFilesAndFolders
             For i = LBound(foldersArray) To UBound(foldersArray)
                 tVar = GetFolderFromPath(foldersArray(i))
                 System.IO.Directory.CreateDirectory(System.IO.Path.Combine(outPath, tVar))
-                CopyFolder(foldersArray(i), System.IO.Path.Combine(outPath, tVar))
+                If Not CopyFolder(foldersArray(i), System.IO.Path.Combine(outPath, tVar)) Then Exit Function
             Next
             CopyFolder = True
         Catch ex As Exception
@@ -366,10 +365,9 @@ Public Class clsFilesAndFolders
                         If (DeleteReadOnly) Then
                             SetFolderReadOnly(d, False)
                         End If
-                        ' ExcludeList is not passed down, so it only stops this level's direct
-                        ' call for that folder. A non-excluded ancestor's nested call still clears
-                        ' the excluded folder's files.
-                        DeleteFilesFromFolder(d, True, DeleteReadOnly)
+                        ' ExcludeList is passed down, so a non-excluded ancestor's nested call
+                        ' also leaves the excluded folder's files.
+                        DeleteFilesFromFolder(d, True, DeleteReadOnly, ExcludeList)
                     End If
                 Next
             End If

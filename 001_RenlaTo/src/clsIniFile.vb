@@ -19,8 +19,8 @@ Public Class clsIniFile
     Public Function SetINIString(ByVal iniFile As String, ByVal SectionName As String, ByVal keyName As String, ByVal keyValue As String) As Boolean
         Try
             ' A Nothing keyValue removes the key, and a Nothing keyName removes the whole section.
-            WritePrivateProfileString(SectionName, keyName, keyValue, iniFile)
-            SetINIString = True
+            ' The API returns zero when nothing was written.
+            SetINIString = (WritePrivateProfileString(SectionName, keyName, keyValue, iniFile) <> 0)
         Catch ex As Exception
             SetINIString = False
         End Try

@@ -94,10 +94,9 @@ Public Class clsLogFile
                 'Get the directory for temp files to open log file
                 Dim str1 As String
                 Dim str2 As String
-                ' Assumes the short date is month/day/year separated by "/". Fewer than three
-                ' parts throws, the Catch handles it, and the open fails. A date with month 3 and
-                ' day 7 becomes yyyy-03-07.
-                Dim lArray() As String = Split(Now.ToShortDateString, "/")
+                ' The date is written as month/day/year whatever the culture. A date with month 3
+                ' and day 7 becomes yyyy-03-07.
+                Dim lArray() As String = Split(Now.ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture), "/")
                 If Len(lArray(0)) = 1 Then lArray(0) = "0" & lArray(0)
                 If Len(lArray(1)) = 1 Then lArray(1) = "0" & lArray(1)
                 str1 = lArray(2) & "-" & lArray(0) & "-" & lArray(1)
@@ -307,11 +306,13 @@ Public Class clsLogFile
 #Region " IDisposable Support "
 
     ''' <summary>
-    ''' Only drops the references and does not write the footer. Call CloseFile_ForWrite first so
-    ''' the footer and any buffered output reach the file.
+    ''' Closes the streams, so buffered output reaches the file, but does not write the footer.
+    ''' Call CloseFile_ForWrite first for the footer.
     ''' </summary>
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
+            If tsOut IsNot Nothing Then tsOut.Close()
+            If tsIn IsNot Nothing Then tsIn.Close()
             tsIn = Nothing
             tsOut = Nothing
         End If

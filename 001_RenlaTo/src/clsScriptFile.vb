@@ -174,7 +174,7 @@ Public Class clsScriptFile
         Try
             sw.WriteLine("msiexec.exe /qn /i " & Chr(34) & msiFile & Chr(34) & " ALLUSERS=1 CHECKBOXA1=0 CHECKBOXA2=1")
             sw.WriteLine("mkdir C:\ProgramData\Autodesk\ApplicationPlugins\DalnoLio2016A.bundle\Contents\Resources")
-            sw.WriteLine("copy " & iniFile & " C:\ProgramData\Autodesk\ApplicationPlugins\DalnoLio2016A.bundle\Contents\Resources\wiconfigswitch.ini")
+            sw.WriteLine("copy " & Chr(34) & iniFile & Chr(34) & " C:\ProgramData\Autodesk\ApplicationPlugins\DalnoLio2016A.bundle\Contents\Resources\wiconfigswitch.ini")
             sw.WriteLine(Chr(34) & "C:\Program Files (x86)\DalnoLio\DalnoLio Maintenance\DalnoLioMaintenance.exe" & Chr(34) & " -InstallDalnoLio")
             sw.Close()
             Return True

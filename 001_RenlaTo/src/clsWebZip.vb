@@ -21,7 +21,7 @@ Public Class clsWebZip
         Dim stream As Stream = response.GetResponseStream
         Dim reader As New StreamReader(stream)
         Using (reader)
-            Do While reader.Peek <> -1
+            Do Until reader.EndOfStream
                 If FilterType.Length > 0 Then
                     str = reader.ReadLine
                     ' GetExtension keeps the dot and compares with case. A FilterType of ".dwg"
@@ -55,7 +55,7 @@ Public Class clsWebZip
     End Function
     ''' <summary>
     ''' The "mailto:" check ignores case. With subject S and body B the result is
-    ''' mailto:X?subject=S&amp;body=B.
+    ''' mailto:X?subject=S&amp;body=B, with S and B escaped for the link.
     ''' </summary>
     Public Function OpenEmail(EmailAddress As String, Optional Subject As String = "", Optional Body As String = "") As Boolean
         Try
@@ -66,11 +66,11 @@ Public Class clsWebZip
                 str = "mailto:" & str
             End If
 
-            If Subject <> "" Then str = str & "?subject=" & Subject
+            If Subject <> "" Then str = str & "?subject=" & Uri.EscapeDataString(Subject)
             If Body <> "" Then
                 ' The first query parameter needs "?" and later ones need "&".
                 str = str & IIf(Subject = "", "?", "&")
-                str = str & "body=" & Body
+                str = str & "body=" & Uri.EscapeDataString(Body)
             End If
 
             Process.Start(str)
