@@ -52,14 +52,21 @@ Public Class DownloaderRulesTests
     Sub CreateScriptFile_OneVersionThenBothInOneChainScript()
         Dim s As Scratch = InProcess.Enter()
         LoadDefaults()
-        s.PlaceUpdater()
         cmdOptions = New clsCommandLine.CommandSwitches With {.isExpress = True}
         myData2018.ExtractPath = s.Folder("extract2018")
         myData2016.ExtractPath = s.Folder("extract2016")
         myData2018.IsSelectedCivil3DVersion = True
         myData2016.IsSelectedCivil3DVersion = False
+        ' A script that cannot be written (no download folder to copy from) is no success, even
+        ' with the updater already installed; the box that says so is answered.
+        Scratch.MakeFile(Path.Combine(s.Lit("C:\DalnoLio\Stnd\Apps"), "DalnoLio Civil 3D Updater.exe"))
+        Dim answer As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() PressKey(WaitForWindow("^DalnoLio Civil 3D Downloader$"), "Return"))
+        Assert.False(CreateScriptFile("C:\DalnoLio\Stnd\Apps", "", "", "", "", myLabel, mypBar))
+        answer.Wait()
+        Assert.False(myData2018.UpdateWaiting)
         Dim reg2018 As String = Scratch.MakeFile(Path.Combine(myData2018.ExtractPath, "DalnoLio_C3D_2018_Install.reg"))
         Dim run2018 As String = "C:\DalnoLio\Stnd\Apps\DalnoLio_C3D_2018_Install.reg"
+        s.PlaceUpdater()
         Assert.True(CreateScriptFile("C:\DalnoLio\Stnd\Apps", "", "", reg2018, run2018, myLabel, mypBar))
         Assert.Equal({
             "rmdir /S /Q ""C:\DalnoLio\Stnd\Apps""",
@@ -140,6 +147,61 @@ Public Class DownloaderRulesTests
         Assert.Equal("Invalid FTP path in patch file", ApplyPatch(patch))
         Scratch.MakeFile(patch, "[PATCH]" & vbCrLf & "Civil3DVersion=2018/2016" & vbCrLf & "ftpPath=http://127.0.0.1:9/" & vbCrLf)
         Assert.Equal("Invalid Civil 3D version specification in patch file", ApplyPatch(patch))
+    End Sub
+
+    <Fact>
+    Sub SetINIString_TellsWhetherTheValueWasWritten()
+        Dim s As New Scratch
+        Dim ini As String = Path.Combine(s.Root, "deploywiconfig.ini")
+        Dim missing As String = Path.Combine(s.Root, "missing", "deploywiconfig.ini")
+        For Each iniFile As Object In {New clsIniFile, New RenlaTo.clsIniFile}
+            Assert.True(iniFile.SetINIString(ini, "UPDATE_PATH", "Path", s.Work))
+            Assert.Equal(s.Work, iniFile.GetINIString(ini, "UPDATE_PATH", "Path", ""))
+            Assert.False(iniFile.SetINIString(missing, "UPDATE_PATH", "Path", s.Work))
+        Next
+    End Sub
+
+    <Fact>
+    Sub UpdatesInstall_EachConfigurationOverwritesOnlyWithANewerSource()
+        Dim s As Scratch = InProcess.Enter()
+        Dim ini As String = Scratch.MakeFile(Path.Combine(s.Work, "deploywiconfig.ini"), String.Join(vbCrLf,
+            "[CONFIGURATION]", "SECTIONS=2", "1=Newer", "2=Older", "[UPDATE_PATH]", "Path=.",
+            "[Newer]", "Source=newer.src", "Target=newer.trg", "[Older]", "Source=older.src", "Target=older.trg"))
+        Dim configurations As New List(Of Func(Of Object)) From {
+            Function() New clsDalnoLio_Civil3D2016_Configuration, Function() New clsDalnoLio_Civil3D2018_Configuration,
+            Function() New RenlaTo.clsDalnoLio_Civil3D2016_Configuration, Function() New RenlaTo.clsDalnoLio_Civil3D2018_Configuration}
+        For Each configuration As Func(Of Object) In configurations
+            Dim saved As Object = configuration()
+            saved.BundleSourceINI = ini
+            saved.SaveBundleDefaults()
+            For Each name As String In {"newer", "older"}
+                File.SetLastWriteTime(Scratch.MakeFile(Path.Combine(s.Work, name & ".src"), "source"), If(name = "newer", Now, Now.AddDays(-1)))
+                File.SetLastWriteTime(Scratch.MakeFile(Path.Combine(s.Work, name & ".trg"), "target"), If(name = "newer", Now.AddDays(-1), Now))
+            Next
+            Assert.True(configuration().UpdatesInstall(New ProgressBar, New Label, New Label))
+            Assert.Equal("source", File.ReadAllText(Path.Combine(s.Work, "newer.trg")))
+            Assert.Equal("target", File.ReadAllText(Path.Combine(s.Work, "older.trg")))
+        Next
+    End Sub
+
+    <Fact>
+    Sub Civil3D_StartsWithTheArgumentsOfTheSetProfile()
+        Dim s As Scratch = InProcess.Enter()
+        Dim started As String = Path.Combine(s.Root, "started.txt")
+        Dim civil3D As New clsDalnoLio_Civil3D
+        civil3D.SetCivil3DVersion(2018, clsDalnoLio_Civil3D.Civil3DProfile.DalnoLio)
+        Assert.Equal(clsDalnoLio_Civil3D.Civil3DProfile.DalnoLio, civil3D.ProfileID)
+        civil3D.ProfileID = clsDalnoLio_Civil3D.Civil3DProfile.Metric
+        Assert.Equal(clsDalnoLio_Civil3D.Civil3DProfile.Metric, civil3D.ProfileID)
+        ' The suite's stand-in notes the arguments it was started with.
+        civil3D.Civil3DPath = Scratch.MakeFile(Path.Combine(s.Bin, "acad.exe"), "#!/bin/sh" & vbLf & "echo ""$*"" > """ & started & """" & vbLf)
+        Scratch.MakeExecutable(civil3D.Civil3DPath)
+        Assert.True(civil3D.StartCivil3D(""))
+        For tries As Integer = 1 To 50
+            If File.Exists(started) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Contains("/p <<C3D_Metric>> /product C3D /language en-US", File.ReadAllText(started))
     End Sub
 
     <Fact>

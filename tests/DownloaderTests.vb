@@ -21,6 +21,9 @@ Public Class DownloaderTests
             Assert.Equal("C3D 2018  initial install ready for download --- C3D 2016  is not installed", shown("Message"))
             Assert.Equal("DalnoLio Civil 3D Standard bundle:  C3D 2016 Disabled", shown("Bundle"))
             Assert.Equal("False", shown("Closed"))
+            ' AutoUpdate off for either version puts the Update mode on hold.
+            s.SaveSettings("DalnoLio Civil 3D Downloader|Settings 2016|AutoUpdate|False")
+            Assert.Equal("True", s.Probe()("Hold"))
         End Using
     End Sub
 

@@ -232,7 +232,11 @@ Public Class clsDalnoLio_Civil3D
 
         For Each p As Process In Process.GetProcesses()
             If p.ProcessName = ACAD_EXE_NAME Then
-                curPath = p.Modules(0).FileName
+                Try
+                    curPath = p.Modules(0).FileName
+                Catch ex As Exception
+                    Return False
+                End Try
                 stopThis = False
 
                 Select Case myC3D.VersionYear
@@ -407,8 +411,9 @@ Public Class clsDalnoLio_Civil3D
 
     ''' <summary>
     ''' Reads from the per-user Visual Basic settings store under the application title, and missing
-    ''' keys fall back to 2018 imperial. A non-numeric saved Version makes CInt throw and returns
-    ''' False, leaving the Path and Profile already read in place.
+    ''' keys fall back to 2018 imperial. The storm-sewer path follows the saved Version. A
+    ''' non-numeric saved Version makes CInt throw and returns False, leaving the Path and Profile
+    ''' already read in place.
     ''' </summary>
     Public Function GetDefaultVersion() As Boolean
 
@@ -416,6 +421,7 @@ Public Class clsDalnoLio_Civil3D
             myC3D.Path = GetSetting(My.Application.Info.Title, "Civil 3D Settings", "Path", C3D_PATH_2018)
             myC3D.Profile = GetSetting(My.Application.Info.Title, "Civil 3D Settings", "Profile", C3D_IMPERIAL_PROFILE_2018)
             myC3D.VersionYear = CInt(GetSetting(My.Application.Info.Title, "Civil 3D Settings", "Version", "2018"))
+            myC3D.StormSanitaryPath = If(myC3D.VersionYear = 2018, SSA_PATH_2018, If(myC3D.VersionYear = 2016, SSA_PATH_2016, ""))
             Return True
         Catch
             Return False
@@ -451,12 +457,25 @@ Public Class clsDalnoLio_Civil3D
         End Set
     End Property
 
+    ''' <summary>
+    ''' The profile is kept as its argument string, so the getter reads the profile name out of it
+    ''' and the setter writes the argument string of the selected version.
+    ''' </summary>
     Public Property ProfileID() As Civil3DProfile
         Get
-            Return CInt(myC3D.Profile)
+            If InStr(myC3D.Profile, "<<C3D_Metric>>") > 0 Then Return Civil3DProfile.Metric
+            If InStr(myC3D.Profile, "<<DalnoLio>>") > 0 Then Return Civil3DProfile.DalnoLio
+            Return Civil3DProfile.Imperial
         End Get
         Set(ByVal value As Civil3DProfile)
-            myC3D.Profile = CStr(value)
+            Select Case myC3D.VersionYear
+                Case 2018
+                    SetProfile_2018(value)
+                Case 2016
+                    SetProfile_2016(value)
+                Case 2014
+                    SetProfile_2014(value)
+            End Select
         End Set
     End Property
 

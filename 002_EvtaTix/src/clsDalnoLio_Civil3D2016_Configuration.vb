@@ -555,13 +555,16 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
                             myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Target file last update date:" & System.IO.File.GetLastWriteTime(trgPathFull).ToString)
                             myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & System.IO.File.GetLastWriteTime(srcPathFull).ToString)
                             If IsDateNewer(System.IO.File.GetLastWriteTime(trgPathFull), System.IO.File.GetLastWriteTime(srcPathFull)) Then
-                                ' Unlike the missing-target branch, this copy is not wrapped. An
-                                ' exception here ends the whole section loop and reaches the catch
-                                ' in UpdatesInstall.
-                                System.IO.File.Copy(srcPathFull, trgPathFull, True)
-                                FilesCopied = FilesCopied + 1
-                                NumFilesCopied = NumFilesCopied + 1
-                                myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = True, file copied")
+                                ' As in the missing-target branch, a failed copy is logged and the
+                                ' loop moves on to the next section.
+                                Try
+                                    System.IO.File.Copy(srcPathFull, trgPathFull, True)
+                                    FilesCopied = FilesCopied + 1
+                                    NumFilesCopied = NumFilesCopied + 1
+                                    myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = True, file copied")
+                                Catch ex As Exception
+                                    myLog.WriteError(ex.Message, "", "")
+                                End Try
                             Else
                                 myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = False, file not copied")
                             End If
@@ -671,7 +674,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
     ''' Empties inPath recursively by deleting every file at every depth. No Directory.Delete is
     ''' called, so inPath and its subfolders remain as empty folders, and callers follow it with a
     ''' clsFilesAndFolders call. A missing inPath returns False. The first exception also returns
-    ''' False and leaves the rest undeleted. Results of the nested calls are not checked.
+    ''' False and leaves the rest undeleted, as does a failed nested call.
     ''' </summary>
     Public Function DeleteFolder(ByVal inPath As String) As Boolean
 
@@ -713,7 +716,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
 
                 SetFolderReadAccess(foldersInFolder(indArray), False)
 
-                DeleteFolder(foldersInFolder(indArray))
+                If Not DeleteFolder(foldersInFolder(indArray)) Then Return False
 
             Next indArray
 
@@ -1038,7 +1041,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
                         ' "C:\DalnoLio\Downloads\C3D 2016\Stnd\Menus" with UpdatePath "D:\Std"
                         ' becomes "D:\Std\Menus". Slashes are normalized after this replacement.
                         If InStr(updateData.SourcePath, DALNOLIO_UPDATE_PATH, CompareMethod.Text) > 0 Then
-                            updateData.SourcePath = Replace(updateData.SourcePath, DALNOLIO_UPDATE_PATH, UpdatePath)
+                            updateData.SourcePath = Replace(updateData.SourcePath, DALNOLIO_UPDATE_PATH, UpdatePath, Compare:=CompareMethod.Text)
                         End If
                         updateData.SourcePath = Replace(updateData.SourcePath, "/", "\")
                         updateData.SourceFullPath = updateData.SourcePath
@@ -1331,13 +1334,13 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
                     If UseNewerThanDate Then
                         myLog.WriteLine("" & vbTab & vbTab & vbTab & vbTab & "---> Last update date in ini file used for date comparison")
                         myLog.WriteLine("" & vbTab & vbTab & vbTab & vbTab & vbTab & "----> Last ini update date:" & NewerThan.ToString)
-                        myLog.WriteLine("" & vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & System.IO.File.GetLastWriteTime(fileName).ToString)
-                        FileIsNewer = IsDateNewer(NewerThan, System.IO.File.GetLastWriteTime(fileName))
+                        myLog.WriteLine("" & vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & System.IO.File.GetLastWriteTime(filesInFolder(indArray)).ToString)
+                        FileIsNewer = IsDateNewer(NewerThan, System.IO.File.GetLastWriteTime(filesInFolder(indArray)))
                     Else
                         myLog.WriteLine("" & vbTab & vbTab & vbTab & vbTab & "---> Source and Target file modification dates used for date comparison")
                         myLog.WriteLine("" & vbTab & vbTab & vbTab & vbTab & vbTab & "----> Target file last update date:" & System.IO.File.GetLastWriteTime(outFileName).ToString)
-                        myLog.WriteLine("" & vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & System.IO.File.GetLastWriteTime(fileName).ToString)
-                        FileIsNewer = IsDateNewer(System.IO.File.GetLastWriteTime(outFileName), System.IO.File.GetLastWriteTime(fileName))
+                        myLog.WriteLine("" & vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" & System.IO.File.GetLastWriteTime(filesInFolder(indArray)).ToString)
+                        FileIsNewer = IsDateNewer(System.IO.File.GetLastWriteTime(outFileName), System.IO.File.GetLastWriteTime(filesInFolder(indArray)))
                     End If
                     If FileIsNewer Then
                         If HasLabel Then lblMessageUpdate.Text = System.IO.Path.Combine(outPath, fileName)
@@ -1409,12 +1412,12 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
         End Try
     End Function
     ''' <summary>
-    ''' Returns True only when dateOld is strictly later than dateNew; equal times give False. For
-    ''' example, dateOld 10:05 and dateNew 10:00 on the same day give True, and swapping them gives
+    ''' Returns True only when dateNew is strictly later than dateOld; equal times give False. For
+    ''' example, dateOld 10:00 and dateNew 10:05 on the same day give True, and swapping them gives
     ''' False.
     ''' </summary>
     Private Function IsDateNewer(ByVal dateOld As Date, ByVal dateNew As Date) As Boolean
-        IsDateNewer = (Date.Compare(dateOld, dateNew) > 0)
+        IsDateNewer = (Date.Compare(dateNew, dateOld) > 0)
     End Function
 
     ''' <summary>

@@ -448,6 +448,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
         Dim myFiles As New clsFilesAndFolders
         For Each myKey As String In myConfigSectionsSource.SectionNames
             vElement += 1
+            vCopied = 0
             Dim vSectionData As ConfigUpdatePath = myConfigSectionsSource.SectionDict.Item(myKey)
 
             With myLog
@@ -505,13 +506,16 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
                             myLog.WriteLine("				----> Target file last update date:" + File.GetLastWriteTime(vTargetPath).ToString)
                             myLog.WriteLine("				----> Source file last update date:" + File.GetLastWriteTime(vSourceFullPath).ToString)
                             If IsDateNewer(File.GetLastWriteTime(vTargetPath), File.GetLastWriteTime(vSourceFullPath)) Then
-                                ' This copy has no local Try. An exception here leaves the loop
-                                ' and is caught in UpdatesInstall, so later sections are not
-                                ' processed.
-                                System.IO.File.Copy(vSourceFullPath, vTargetPath, True)
-                                mvCopied += 1
-                                vCopied += 1
-                                myLog.WriteLine("			---> Date comparison = True, file copied")
+                                ' As in the missing-target branch, a failed copy is logged and the
+                                ' loop moves on to the next section.
+                                Try
+                                    System.IO.File.Copy(vSourceFullPath, vTargetPath, True)
+                                    mvCopied += 1
+                                    vCopied += 1
+                                    myLog.WriteLine("			---> Date comparison = True, file copied")
+                                Catch ex As Exception
+                                    myLog.WriteError(ex.Message, "", "")
+                                End Try
                             Else
                                 myLog.WriteLine("			---> Date comparison = False, file not copied")
                             End If
@@ -593,7 +597,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
     ''' <summary>
     ''' Removes every file under inPath, clearing the read-only flag first because File.Delete fails
     ''' on read-only files. The folders themselves stay in place. Returns False when inPath is
-    ''' missing or any delete throws. Results of the recursive calls are not checked.
+    ''' missing or any delete, nested ones included, throws.
     ''' </summary>
     Public Function DeleteFolder(inPath As String) As Boolean
 
@@ -615,7 +619,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
             For i = LBound(folders) To UBound(folders)
                 GetFolderFromPath(folders(i))
                 SetFolderReadAccess(folders(i), False)
-                DeleteFolder(folders(i))
+                If Not DeleteFolder(folders(i)) Then Return False
             Next i
 
             Return True
@@ -1215,14 +1219,14 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
                             'file is newer than the ini file is dated so file can be copied even though the modification date is older
                             myLog.WriteLine("				---> Last update date in ini file used for date comparison")
                             myLog.WriteLine("					----> Last ini update date:" + NewerThan.ToString)
-                            myLog.WriteLine("					----> Source file last update date:" + File.GetLastWriteTime(mvFile).ToString)
-                            mvTest = IsDateNewer(NewerThan, File.GetLastWriteTime(mvFile))
+                            myLog.WriteLine("					----> Source file last update date:" + File.GetLastWriteTime(files(i)).ToString)
+                            mvTest = IsDateNewer(NewerThan, File.GetLastWriteTime(files(i)))
                         Else
                             'compare the target file date with the source file date
                             myLog.WriteLine("				---> Source and Target file modification dates used for date comparison")
                             myLog.WriteLine("					----> Target file last update date:" + File.GetLastWriteTime(mvNewFileName).ToString)
-                            myLog.WriteLine("					----> Source file last update date:" + File.GetLastWriteTime(mvFile).ToString)
-                            mvTest = IsDateNewer(File.GetLastWriteTime(mvNewFileName), File.GetLastWriteTime(mvFile))
+                            myLog.WriteLine("					----> Source file last update date:" + File.GetLastWriteTime(files(i)).ToString)
+                            mvTest = IsDateNewer(File.GetLastWriteTime(mvNewFileName), File.GetLastWriteTime(files(i)))
                         End If
                         If mvTest Then
                             If isLabelNothing Then lblMessageUpdate.Text = Path.Combine(outPath, mvFile)
@@ -1294,12 +1298,12 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
 
     End Function
     ''' <summary>
-    ''' True only when the first argument is strictly later than the second, and equal dates give
+    ''' True only when the second argument is strictly later than the first, and equal dates give
     ''' False. Argument order matters at every call site.
     ''' </summary>
     Private Function IsDateNewer(dateOld As Date, dateNew As Date) As Boolean
 
-        Return Date.Compare(dateOld, dateNew) > 0
+        Return Date.Compare(dateNew, dateOld) > 0
 
     End Function
     ''' <summary>

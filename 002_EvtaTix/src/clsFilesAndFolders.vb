@@ -123,12 +123,12 @@ Public Class clsFilesAndFolders
                 End If
 
                 If doRename Then
-                    ' Only the base name is tested, so oldName appearing only in the extension
-                    ' does not cause a rename.
+                    ' Only the base name is tested and renamed, so neither the folder part nor the
+                    ' extension changes.
                     outFilename = GetBaseName(inFiles(i))
                     If outFilename.Contains(oldName) Then
                         outFileSpec = Path.Combine(outPath, GetFolderFromPath(inFiles(i)))
-                        outFilename = outFileSpec.Replace(oldName, newName)
+                        outFilename = Path.Combine(outPath, outFilename.Replace(oldName, newName) & GetExtension(inFiles(i)))
                         ' File.Move throws if the renamed file already exists. The Catch then
                         ' stops processing at this level and returns False.
                         File.Move(outFileSpec, outFilename)
@@ -140,8 +140,8 @@ Public Class clsFilesAndFolders
             Dim temppath As String
             LowBound = LBound(inFolders)
             UpBound = UBound(inFolders)
-            ' Nested levels always pass MakeWritable as True, and their result is not checked. A
-            ' failure below shows its own message, but this level still returns True.
+            ' Nested levels get the caller's MakeWritable. A failure below shows its own message,
+            ' and this level then returns False as well.
             For i = LowBound To UpBound
                 outFilename = Me.GetFolderFromPath(inFolders(i))
                 temppath = Path.Combine(outPath, outFilename)
@@ -159,7 +159,7 @@ Public Class clsFilesAndFolders
                 End If
 
                 ' Copying files to sub-directory
-                CopyFolder(inFolders(i), Path.Combine(outPath, outFilename), oldName, newName, True)
+                If Not CopyFolder(inFolders(i), Path.Combine(outPath, outFilename), oldName, newName, MakeWritable) Then Exit Function
 
             Next i
             ' Sanity checks
@@ -208,7 +208,7 @@ Public Class clsFilesAndFolders
             ' process sub-directories
             LowBound = LBound(inFolders)
             UpBound = UBound(inFolders)
-            ' The nested result is ignored here too.
+            ' A failed nested copy fails this level too.
             For i = LowBound To UpBound
                 outFilename = Me.GetFolderFromPath(inFolders(i))
 
@@ -216,7 +216,7 @@ Public Class clsFilesAndFolders
                 Directory.CreateDirectory(Path.Combine(outPath, outFilename))
 
                 ' Copying files to sub-directory
-                CopyFolder(inFolders(i), Path.Combine(outPath, outFilename))
+                If Not CopyFolder(inFolders(i), Path.Combine(outPath, outFilename)) Then Exit Function
             Next i
             ' Sanity checks
             CopyFolder = True

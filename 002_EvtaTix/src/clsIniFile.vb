@@ -43,10 +43,8 @@ Public Class clsIniFile
                                  ByVal keyName As String, ByVal keyValue As String) As Boolean
         Try
             ' A keyValue of Nothing deletes the key, and a keyName of Nothing deletes the whole
-            ' section. The API's return value is not read, so True means only that the call raised
-            ' no exception.
-            WritePrivateProfileString(SectionName, keyName, keyValue, iniFile)
-            Return True
+            ' section. The API returns zero when nothing was written.
+            Return WritePrivateProfileString(SectionName, keyName, keyValue, iniFile) <> 0
 
         Catch ex As Exception
             Return False

@@ -96,10 +96,9 @@ Public Class clsLogFile
 
         Try
             If Len(fileName) = 0 Then
-                ' Assumes a short date of month/day/year split by slashes. Month 3 and day 7 are
-                ' padded to 03 and 07, giving year-03-07, so the names sort by date. With fewer
-                ' than three parts the indexing throws and the function returns False.
-                theDate = Split(Now.ToShortDateString, "/")
+                ' The date is written as month/day/year whatever the culture. Month 3 and day 7 are
+                ' padded to 03 and 07, giving year-03-07, so the names sort by date.
+                theDate = Split(Now.ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture), "/")
                 If Len(theDate(0)) = 1 Then theDate(0) = "0" & theDate(0)
                 If Len(theDate(1)) = 1 Then theDate(1) = "0" & theDate(1)
                 strDate = theDate(2) & "-" & theDate(0) & "-" & theDate(1)
@@ -307,9 +306,11 @@ Public Class clsLogFile
     ' IDisposable
     Protected Overridable Sub Dispose(disposing As Boolean)
 
-        ' The streams are only dereferenced here, not closed. Call the matching CloseFile method
-        ' first so the footer is written and the file handle released.
+        ' The streams are closed here, so buffered output reaches the file, but no footer is
+        ' written. Call the matching CloseFile method first for the footer.
         If Not Me.disposedValue Then
+            If tsOut IsNot Nothing Then tsOut.Close()
+            If tsIn IsNot Nothing Then tsIn.Close()
             tsIn = Nothing
             tsOut = Nothing
         End If

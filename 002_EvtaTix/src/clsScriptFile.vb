@@ -75,6 +75,7 @@ Public Class clsScriptFile
 
             Return True
         Catch ex As Exception
+            mySW.Close()
             MsgBox("CreateInstallScriptServer exception: " & ex.Message)
             Return False
         End Try

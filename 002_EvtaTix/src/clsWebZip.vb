@@ -35,7 +35,7 @@ Public Class clsWebZip
         Using reader As New IO.StreamReader(responseStream)
 
             ' Read each line in the response stream and add it to the Listing property.
-            Do While reader.Peek <> -1
+            Do Until reader.EndOfStream
                 If FilterType.Length > 0 Then
                     strLine = reader.ReadLine
                     ' GetExtension keeps the dot and compares case-sensitively, so FilterType must
@@ -77,14 +77,14 @@ Public Class clsWebZip
             ' prefixed twice.
             If LCase(Left(strTemp, 7)) <> "mailto:" Then strTemp = "mailto:" & strTemp
             If Subject <> "" Then
-                strTemp = strTemp & "?subject=" & Subject
+                strTemp = strTemp & "?subject=" & Uri.EscapeDataString(Subject)
             End If
             If Body <> "" Then
                 ' The body joins with & after a subject and with ? when it stands alone, e.g.
-                ' mailto:X?subject=S&body=B or mailto:X?body=B. Both values are inserted as given,
-                ' so callers must encode characters such as &, ? or spaces themselves.
+                ' mailto:X?subject=S&body=B or mailto:X?body=B. Both values are escaped, so
+                ' characters such as &, # or line breaks stay in the link.
                 strTemp = strTemp & IIf(Subject = "", "?", "&")
-                strTemp = strTemp & "body=" & Body
+                strTemp = strTemp & "body=" & Uri.EscapeDataString(Body)
             End If
 
             System.Diagnostics.Process.Start(strTemp)
@@ -313,6 +313,7 @@ Public Class clsWebZip
     ' IDisposable
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me.disposedValue Then
+            If myZip IsNot Nothing Then myZip.Dispose()
         End If
         Me.disposedValue = True
     End Sub

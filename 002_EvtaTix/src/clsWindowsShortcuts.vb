@@ -54,12 +54,12 @@ Public Class clsWindowsShortcuts
         Try
             Select Case ShortcutType
                 Case DesktopShortcutType.dstBoth
-                    Select Case True
-                        Case IO.File.Exists(myShortcut)
-                            IO.File.Delete(myShortcut)
-                        Case IO.File.Exists(CommonShortcut)
-                            IO.File.Delete(CommonShortcut)
-                    End Select
+                    If IO.File.Exists(myShortcut) Then
+                        IO.File.Delete(myShortcut)
+                    End If
+                    If IO.File.Exists(CommonShortcut) Then
+                        IO.File.Delete(CommonShortcut)
+                    End If
                 Case DesktopShortcutType.dstCommon
                     If IO.File.Exists(CommonShortcut) Then
                         IO.File.Delete(CommonShortcut)

@@ -203,6 +203,8 @@ Public Class frmExpress
 		Else
 			ck2016.Checked = False
 			DisableForRun(False)
+			pBar.Visible = False
+			Me.Cursor = Cursors.Arrow
 			myData2016.UpdateWaiting = False
 			SaveUpdateSettings2016()
 			Return bReturn
@@ -235,6 +237,8 @@ Public Class frmExpress
 			End If
 		Else
 			DisableForRun(False)
+			pBar.Visible = False
+			Me.Cursor = Cursors.Arrow
 			myData2018.UpdateWaiting = False
 			SaveUpdateSettings2018()
 			Return bReturn

@@ -280,9 +280,9 @@ Public Class frmMain
 
 
         If bValue Then
-            ckRemoveMaint.Enabled = IsDalnoLio_Maintenance_2016_Shortcut_Installed()
-        Else
             ckRemoveMaint.Enabled = False
+        Else
+            ckRemoveMaint.Enabled = IsDalnoLio_Maintenance_2016_Shortcut_Installed()
         End If
 
         ' Unlocking hands control back to the Express/Advanced rules instead of leaving every

@@ -402,7 +402,6 @@ Module modFTP
                         myLabel.Text = "Extracting Apps"
                         If ExtractPackage(dProtectPath, unZipAppsPath, mypBar, myLabel) Then
                             myLabel.Text = "App unzip complete"
-                            DownloadAndExtract = True
                         Else
                             DownloadAndExtract = False
                             myLabel.Text = "Unknown error during app extraction"
@@ -448,7 +447,6 @@ Module modFTP
             If IO.Directory.Exists(appsPath) Then
                 IO.Directory.Delete(appsPath, True)
             End If
-            DownloadAndExtract = True
 
         Catch ex As Exception
             myLabel.Text = "Download/Extract Exception: " + ex.Message

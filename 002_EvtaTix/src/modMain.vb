@@ -55,11 +55,12 @@ Module modMain
             Call myDialogs.ProgressBarSetup(.pBar, 1, 5, 1, .lblMessage, "Initializing Connection")
             .Show()
             Call LoadDefaults()
-            cmdOptions.isUpdaterHold = Not myData2018.AutoUpdate Or Not myData2016.AutoUpdate
             Call myDialogs.ProgressBarUpdate(splash.pBar, Nothing, "")
             Using myCL As New clsCommandLine
                 cmdOptions = myCL.ParseCommandLine
             End Using
+            ' The hold is on when a switch asks for it or either version has AutoUpdate off.
+            cmdOptions.isUpdaterHold = cmdOptions.isUpdaterHold Or Not myData2018.AutoUpdate Or Not myData2016.AutoUpdate
             ' A pending update saved by an earlier run overrides every command switch. The run
             ' becomes automatic and express, and each waiting version is forced to be selected so
             ' its script is used again.

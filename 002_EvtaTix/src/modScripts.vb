@@ -88,7 +88,7 @@ Module modScripts
                         myData2018.scriptFilename = scriptFileName
                     Case Else
                         scriptFileName = System.IO.Path.Combine(myData2016.ExtractPath, myData2016.InstallScriptPath)
-                        myData2018.scriptFilename = scriptFileName
+                        myData2016.scriptFilename = scriptFileName
                 End Select
                 result = RunScriptFile(scriptFileName, "")
             End If
@@ -166,10 +166,9 @@ Module modScripts
                         result = MSF.CreateInstallScript(chainScriptFile, AppPath, updaterZip, updaterPath, arglist, regFileName2016, regFileRun2016, regFileName2018, regFileRun2018)
                     End Using
                 End If
-                ' At this point success requires the updater in either the unzip folder or the
+                ' A script that was created also needs the updater in either the unzip folder or the
                 ' install folder.
-                result = IO.File.Exists(updaterZip) Or IO.File.Exists(updaterPath)
-                If Not result Then
+                If result And Not (IO.File.Exists(updaterZip) Or IO.File.Exists(updaterPath)) Then
                     myLabel.Text = "DalnoLio Civil 3D Updater was not found - script will not run"
                     result = False
                 End If
