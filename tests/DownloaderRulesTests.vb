@@ -198,7 +198,7 @@ Public Class DownloaderRulesTests
         Scratch.MakeExecutable(civil3D.Civil3DPath)
         Assert.True(civil3D.StartCivil3D(""))
         For tries As Integer = 1 To 50
-            If File.Exists(started) Then Exit For
+            If File.Exists(started) AndAlso New FileInfo(started).Length > 0 Then Exit For
             Threading.Thread.Sleep(100)
         Next
         Assert.Contains("/p <<C3D_Metric>> /product C3D /language en-US", File.ReadAllText(started))
