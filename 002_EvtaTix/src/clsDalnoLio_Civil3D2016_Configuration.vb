@@ -255,7 +255,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
         Dim LatestFTPDate As Date
         Dim FTPFile As String
         Dim ftpStream As System.IO.StreamReader
-        Dim lastUpdateFile As String
+        Dim latestUpdate As String
 
         ' Path.Combine treats "/" as a separator, so an ftpPath ending in "/" is joined as a URL.
         ' Without the trailing slash, a "\" is inserted.
@@ -273,9 +273,9 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
             End Using
 
             ftpStream = New System.IO.StreamReader(myLatestUpdateFile)
-            lastUpdateFile = ftpStream.ReadLine()
+            latestUpdate = ftpStream.ReadLine()
             Try
-                LatestFTPDate = CDate(lastUpdateFile)
+                LatestFTPDate = CDate(latestUpdate)
             Catch
                 LatestFTPDate = DATE_MIN
             End Try
@@ -324,7 +324,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
         Dim numFiles As Integer
         Dim UpdateInstallGood As Boolean = False
 
-        Dim NewLastUpdateDate As Boolean
+        Dim keepAutoUpdate As Boolean
 
         ' Deleting the previous log before any change means a locked log aborts the update with
         ' nothing touched. The log then starts fresh on each run.
@@ -404,9 +404,9 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
 
             ' Keeps the user's AutoUpdate choice while the other parameters are replaced by those
             ' of the source INI.
-            NewLastUpdateDate = myIniParams.AutoUpdate
+            keepAutoUpdate = myIniParams.AutoUpdate
             myIniParams = myIniParamsSource
-            myIniParams.AutoUpdate = NewLastUpdateDate
+            myIniParams.AutoUpdate = keepAutoUpdate
 
             ' Records the online date read at construction, or DATE_MIN if it could not be read.
             ' This is in memory only; SaveDefaults writes it to the registry.

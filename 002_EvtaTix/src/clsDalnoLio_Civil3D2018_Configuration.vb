@@ -241,7 +241,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
     ''' </summary>
     Public Function GetLatestUpdateAvailable() As Date
         'client asks server for file, server sends file
-        Dim localTempPath As String = Path.Combine(myDownloadData.ftpPath, FTP_DATE_FILE)
+        Dim ftpDateFile As String = Path.Combine(myDownloadData.ftpPath, FTP_DATE_FILE)
 
         Try
             'remove existing file if it exists
@@ -251,7 +251,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
 
             'retrieve the date file from the server
             Using zip As New clsWebZip
-                zip.DownloadFile(localTempPath, myLatestUpdateFile)
+                zip.DownloadFile(ftpDateFile, myLatestUpdateFile)
             End Using
 
             'read file from temp location
@@ -1168,7 +1168,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
         Dim mvFile As String
         Dim mvNewFileName As String
         Dim mvTest As Boolean = False
-        Dim isLabelNothing = Not IsNothing(lblMessageUpdate)
+        Dim hasLabel = Not IsNothing(lblMessageUpdate)
 
         myLog.WriteLine("")
         myLog.WriteLine("		````````````````````````````````````````````````")
@@ -1183,7 +1183,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
             End If
             myLog.WriteLine("			--> Target Path: " + outPath)
             'test for target path - if it does not exist then create it
-            If isLabelNothing Then lblMessageUpdate.Text = outPath
+            If hasLabel Then lblMessageUpdate.Text = outPath
             Application.DoEvents()
             If Not Directory.Exists(outPath) Then
                 myLog.WriteLine("				--> Target Path does not exist")
@@ -1207,7 +1207,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
                 myLog.WriteLine("				----> Target File: " + mvNewFileName)
                 Select Case True
                     Case Not File.Exists(mvNewFileName)
-                        If isLabelNothing Then lblMessageUpdate.Text = mvNewFileName
+                        If hasLabel Then lblMessageUpdate.Text = mvNewFileName
                         Application.DoEvents()
                         'target file does not exist
                         File.Copy(files(i), mvNewFileName, True)
@@ -1229,7 +1229,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
                             mvTest = IsDateNewer(File.GetLastWriteTime(mvNewFileName), File.GetLastWriteTime(files(i)))
                         End If
                         If mvTest Then
-                            If isLabelNothing Then lblMessageUpdate.Text = Path.Combine(outPath, mvFile)
+                            If hasLabel Then lblMessageUpdate.Text = Path.Combine(outPath, mvFile)
                             Application.DoEvents()
                             ' File.Copy with overwrite fails on a read-only target, so the flag is
                             ' cleared first.
@@ -1311,28 +1311,28 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
     ''' </summary>
     Public Sub SetFolderReadAccess(FolderName As String, SetReadOnly As Boolean)
 
-        Dim attributes As IO.DirectoryInfo = New IO.DirectoryInfo(FolderName)
+        Dim dirInfo As IO.DirectoryInfo = New IO.DirectoryInfo(FolderName)
         If SetReadOnly Then
-            attributes.Attributes = attributes.Attributes Or IO.FileAttributes.ReadOnly
+            dirInfo.Attributes = dirInfo.Attributes Or IO.FileAttributes.ReadOnly
         Else
-            attributes.Attributes = attributes.Attributes And Not IO.FileAttributes.ReadOnly
+            dirInfo.Attributes = dirInfo.Attributes And Not IO.FileAttributes.ReadOnly
         End If
 
     End Sub
     Public Function IsFolderReadonly(FolderName As String) As Boolean
-        Dim attributes As IO.DirectoryInfo = New IO.DirectoryInfo(FolderName)
-        IsFolderReadonly = (attributes.Attributes And IO.FileAttributes.ReadOnly) <> 0
+        Dim dirInfo As IO.DirectoryInfo = New IO.DirectoryInfo(FolderName)
+        IsFolderReadonly = (dirInfo.Attributes And IO.FileAttributes.ReadOnly) <> 0
     End Function
     Public Sub SetFileReadAccess(FileName As String, SetReadOnly As Boolean)
 
-        Dim attributes As FileInfo = New IO.FileInfo(FileName)
-        attributes.IsReadOnly = SetReadOnly
+        Dim fInfo As FileInfo = New IO.FileInfo(FileName)
+        fInfo.IsReadOnly = SetReadOnly
 
     End Sub
     Public Function IsFileReadOnly(FileName As String) As Boolean
 
-        Dim attributes As FileInfo = New IO.FileInfo(FileName)
-        Return attributes.IsReadOnly
+        Dim fInfo As FileInfo = New IO.FileInfo(FileName)
+        Return fInfo.IsReadOnly
 
     End Function
 #Region "IDisposable Support"

@@ -43,11 +43,11 @@ Public Class frmExpress
 		ck2016.Checked = myData2016.IsSelectedCivil3DVersion
 		ck2018.Checked = myData2018.IsSelectedCivil3DVersion
 		' Versions not installed are unchecked and locked unless admin and advanced are both set.
-		If My2016Config.IsCivil3DInstalled = False And Not (cmdOptions.isAdmin And cmdOptions.isAdvanced) Then
+		If my2016Config.IsCivil3DInstalled = False And Not (cmdOptions.isAdmin And cmdOptions.isAdvanced) Then
 			ck2016.Checked = False
 			ck2016.Enabled = False
 		End If
-		If My2018Config.IsCivil3DInstalled = False And Not (cmdOptions.isAdmin And cmdOptions.isAdvanced) Then
+		If my2018Config.IsCivil3DInstalled = False And Not (cmdOptions.isAdmin And cmdOptions.isAdvanced) Then
 			ck2018.Checked = False
 			ck2018.Enabled = False
 		End If
@@ -68,13 +68,13 @@ Public Class frmExpress
 		Select Case True
 			' Select Case True takes the first true case, so the both-disabled case must stay
 			' ahead of the single-version cases.
-			Case My2016Config.IsBundleDisabled And My2018Config.IsBundleDisabled
+			Case my2016Config.IsBundleDisabled And my2018Config.IsBundleDisabled
 				sBundleMessage = sBundleMessage & " C3D 2018 Disabled, C3D 2016 Disabled"
 
-			Case My2018Config.IsBundleDisabled
+			Case my2018Config.IsBundleDisabled
 				sBundleMessage = sBundleMessage & " C3D 2018 Disabled"
 
-			Case My2016Config.IsBundleDisabled
+			Case my2016Config.IsBundleDisabled
 				sBundleMessage = sBundleMessage & " C3D 2016 Disabled"
 
 			Case Else
@@ -119,22 +119,22 @@ Public Class frmExpress
 		' Automatic runs that are not forced close without downloading when nothing is due.
 		If cmdOptions.isAutomatic = True And cmdOptions.ForceDownload = False Then
 
-			Dim bUpdate As Boolean = False
+			Dim bUpToDate As Boolean = False
 
 			Select Case True
 				Case (myData2016.IsSelectedCivil3DVersion And myData2018.IsSelectedCivil3DVersion)
-					bUpdate = myData2016.isUpToDate And myData2018.isUpToDate
+					bUpToDate = myData2016.isUpToDate And myData2018.isUpToDate
 
 				Case myData2018.IsSelectedCivil3DVersion
-					bUpdate = myData2018.isUpToDate
+					bUpToDate = myData2018.isUpToDate
 
 				Case Else
-					bUpdate = myData2016.isUpToDate
+					bUpToDate = myData2016.isUpToDate
 			End Select
 			' A waiting update forces a run even when every selected version is up to date.
-			If (myData2016.UpdateWaiting Or myData2018.UpdateWaiting) = True Then bUpdate = False
+			If (myData2016.UpdateWaiting Or myData2018.UpdateWaiting) = True Then bUpToDate = False
 
-			If bUpdate Then
+			If bUpToDate Then
 				Me.Close()
 				Return True
 			End If
@@ -255,11 +255,11 @@ Public Class frmExpress
 
 		' DisableForRun(False) re-enabled both boxes, so versions not installed are locked again
 		' unless admin and advanced are both set.
-		If My2016Config.IsCivil3DInstalled = False And Not (cmdOptions.isAdmin And cmdOptions.isAdvanced) Then
+		If my2016Config.IsCivil3DInstalled = False And Not (cmdOptions.isAdmin And cmdOptions.isAdvanced) Then
 			ck2016.Checked = False
 			ck2016.Enabled = False
 		End If
-		If My2018Config.IsCivil3DInstalled = False And Not (cmdOptions.isAdmin And cmdOptions.isAdvanced) Then
+		If my2018Config.IsCivil3DInstalled = False And Not (cmdOptions.isAdmin And cmdOptions.isAdvanced) Then
 			ck2018.Checked = False
 			ck2018.Enabled = False
 		End If

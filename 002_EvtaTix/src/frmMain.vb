@@ -140,15 +140,15 @@ Public Class frmMain
 
         Dim ftpPath As String
         Dim fName As String
-        Dim list1 As ftpLists
+        Dim zipLists As ftpLists
         If rad2018.Checked = True Then
             ftpPath = myData2018.ftpPath
             fName = myData2018.zipFilename
-            list1 = zipLists2018
+            zipLists = zipLists2018
         Else
             ftpPath = myData2016.ftpPath
             fName = myData2016.zipFilename
-            list1 = zipLists2016
+            zipLists = zipLists2016
         End If
 
         txtDownloadPath.Text = ftpPath
@@ -158,10 +158,10 @@ Public Class frmMain
 
 
         ' The returned text is shown on the label whether or not the file names are applied.
-        Dim sMessage As String = ListFTPFiles(rad2018.Checked, list1)
+        Dim sMessage As String = ListFTPFiles(rad2018.Checked, zipLists)
 
         If sMessage.Length > 0 Then
-            SetFTPZipFileNames(list1)
+            SetFTPZipFileNames(zipLists)
         End If
 
         lblMessage.Text = sMessage
@@ -516,8 +516,8 @@ Public Class frmMain
 
         If sWebPath.Length > 0 Then
             ' The Using block disposes the web helper as soon as the page has been opened.
-            Using w1 As New clsWebZip
-                w1.OpenURL(sWebPath)
+            Using myWebBrowser As New clsWebZip
+                myWebBrowser.OpenURL(sWebPath)
             End Using
         End If
     End Sub
@@ -628,8 +628,8 @@ Public Class frmMain
 
         Dim fName As String = ""
 
-        Using d1 As New clsFormDialogs
-            fName = d1.OpenFile(OpenFileDialog1, txtExtractPath.Text)
+        Using fileDialogs As New clsFormDialogs
+            fName = fileDialogs.OpenFile(OpenFileDialog1, txtExtractPath.Text)
         End Using
 
         If fName.Length > 0 Then
@@ -641,16 +641,16 @@ Public Class frmMain
 
     Private Sub ReSplash()
         Dim fSplashForm As New frmSplash
-        Dim _b As New clsFormDialogs
+        Dim splashDialogs As New clsFormDialogs
 
         With fSplashForm
             .lblMessage.Text = "Initializing FTP Connection"
             ' Range 0 to 4 with step 1 matches the four ProgressBarUpdate calls below.
-            Call _b.ProgressBarSetup(.pBar, 0, 4, 1, Nothing, "")
+            Call splashDialogs.ProgressBarSetup(.pBar, 0, 4, 1, Nothing, "")
             .Show()
         End With
-        _b.ProgressBarUpdate(fSplashForm.pBar, Nothing, "")
-        _b.ProgressBarUpdate(fSplashForm.pBar, Nothing, "")
+        splashDialogs.ProgressBarUpdate(fSplashForm.pBar, Nothing, "")
+        splashDialogs.ProgressBarUpdate(fSplashForm.pBar, Nothing, "")
 
         If myData2018.IsSelectedCivil3DVersion Then
             ' The release notes download goes to the user's TEMP folder.
@@ -674,9 +674,9 @@ Public Class frmMain
         SetDefaultPaths()
 
 
-        _b.ProgressBarUpdate(fSplashForm.pBar, Nothing, "")
+        splashDialogs.ProgressBarUpdate(fSplashForm.pBar, Nothing, "")
         GetFTPList()
-        _b.ProgressBarUpdate(fSplashForm.pBar, Nothing, "")
+        splashDialogs.ProgressBarUpdate(fSplashForm.pBar, Nothing, "")
         txtDownloadFile.Enabled = False
         txtDownloadPath.Enabled = False
 
@@ -687,9 +687,9 @@ Public Class frmMain
     Private Sub btnZipFile_Click(sender As Object, e As EventArgs) Handles btnZipFile.Click
 
 
-        Using d1 As New clsFormDialogs
+        Using fileDialogs As New clsFormDialogs
 
-            Dim sfName As String = d1.OpenZipFile(OpenFileDialog1, txtExtractPath.Text)
+            Dim sfName As String = fileDialogs.OpenZipFile(OpenFileDialog1, txtExtractPath.Text)
             If sfName.Length > 0 Then
                 txtZipFile.Text = sfName
 

@@ -313,8 +313,8 @@ Module modFTP
         Dim unZipPath As String = ""
         Dim unZipAppsPath As String = ""
         Dim zipAppsFilename As String = ""
-        Dim dProtectPath As String = ""
-        Dim dProtectFilename As String = ""
+        Dim appsDestinationFilename As String = ""
+        Dim destinationFilename As String = ""
         Dim appsPath As String = ""
         Dim defaultFilename As String = ""
         Dim skipDownload As Boolean
@@ -341,7 +341,7 @@ Module modFTP
             skipExtract = myData2018.skipExtract
             unZipPath = myData2018.ExtractPath
             defaultFilename = myData2018.SourceFilename
-            dProtectFilename = myData2018.DestinationFilename
+            destinationFilename = myData2018.DestinationFilename
         Else
             If Not myData2016.skipExtract Then
                 'Remove any previous update files
@@ -362,13 +362,13 @@ Module modFTP
             skipExtract = myData2016.skipExtract
             unZipPath = myData2016.ExtractPath
             defaultFilename = myData2016.SourceFilename
-            dProtectFilename = myData2016.DestinationFilename
+            destinationFilename = myData2016.DestinationFilename
         End If
 
         If zipLists.appZipList.Count > 0 Then
             zipAppsFilename = zipLists.appZipFile
             unZipAppsPath = "C:\DalnoLio\Downloads\C3D Apps"
-            dProtectPath = IO.Path.Combine(unZipAppsPath, IO.Path.GetFileName(zipAppsFilename))
+            appsDestinationFilename = IO.Path.Combine(unZipAppsPath, IO.Path.GetFileName(zipAppsFilename))
         End If
 
         Try
@@ -400,7 +400,7 @@ Module modFTP
 
                     If zipLists.appZipList.Count > 0 Then
                         myLabel.Text = "Extracting Apps"
-                        If ExtractPackage(dProtectPath, unZipAppsPath, mypBar, myLabel) Then
+                        If ExtractPackage(appsDestinationFilename, unZipAppsPath, mypBar, myLabel) Then
                             myLabel.Text = "App unzip complete"
                         Else
                             DownloadAndExtract = False
@@ -411,7 +411,7 @@ Module modFTP
                 End If
 
             Else
-                If DownloadAndExtractPackage(defaultFilename, dProtectFilename, unZipPath, mypBar, myLabel) Then
+                If DownloadAndExtractPackage(defaultFilename, destinationFilename, unZipPath, mypBar, myLabel) Then
                     myLabel.Text = "Download and unzip complete"
                     DownloadAndExtract = True
                 Else
@@ -427,12 +427,12 @@ Module modFTP
                     End If
 
                     'Clear previous app zip file if it exists
-                    If IO.File.Exists(dProtectPath) Then
-                        IO.File.Delete(dProtectPath)
+                    If IO.File.Exists(appsDestinationFilename) Then
+                        IO.File.Delete(appsDestinationFilename)
                     End If
 
                     myLabel.Text = "Downloading and Extracting Apps"
-                    If DownloadAndExtractPackage(zipAppsFilename, dProtectPath, unZipAppsPath, mypBar, myLabel) Then
+                    If DownloadAndExtractPackage(zipAppsFilename, appsDestinationFilename, unZipAppsPath, mypBar, myLabel) Then
                         myLabel.Text = "Download and unzip complete"
                         DownloadAndExtract = True
                     Else

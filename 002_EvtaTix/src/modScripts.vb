@@ -10,7 +10,7 @@ Module modScripts
         Dim reg2018Run As String = ""
         Dim dlAppPath As String = ""
         Dim scriptFileName As String = ""
-        Dim nonWaiting As Boolean = False
+        Dim allWaiting As Boolean = False
         ' The first true case wins. An explicit -updateRegistry is kept, server mode forces it on,
         ' and DalnoLio mode forces it off. Otherwise it is on only for a first run of a selected
         ' version. With nothing selected the flag stays as parsed.
@@ -49,7 +49,7 @@ Module modScripts
                 ' When every selected version already has a waiting update, the existing script is
                 ' reused and not rebuilt. With both selected, one waiting version is not enough to
                 ' skip the rebuild.
-                nonWaiting = myData2016.UpdateWaiting And myData2018.UpdateWaiting
+                allWaiting = myData2016.UpdateWaiting And myData2018.UpdateWaiting
             Case myData2018.IsSelectedCivil3DVersion
                 If cmdOptions.updateRegistry Then
                     With myData2018
@@ -58,7 +58,7 @@ Module modScripts
                     End With
                 End If
                 dlAppPath = "C:\DalnoLio\Stnd\Apps"
-                nonWaiting = myData2018.UpdateWaiting
+                allWaiting = myData2018.UpdateWaiting
             Case Else
                 If cmdOptions.updateRegistry Then
                     With myData2016
@@ -67,9 +67,9 @@ Module modScripts
                     End With
                 End If
                 dlAppPath = "C:\DalnoLio\Stnd\Apps"
-                nonWaiting = myData2016.UpdateWaiting
+                allWaiting = myData2016.UpdateWaiting
         End Select
-        If Not nonWaiting Then
+        If Not allWaiting Then
             result = CreateScriptFile(dlAppPath, reg2016Zip, reg2016Run, reg2018Zip, reg2018Run, myLabel, mypBar)
         End If
 
