@@ -445,9 +445,9 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
                                 As Integer
 
       Dim returnValue As Integer = 0
-      Dim fileCopy As Integer = 0
+      Dim filesCopied As Integer = 0
       Dim sectionCount As Integer = 0
-      Dim AddSection As ConfigUpdatePath
+      Dim ConfigSection As ConfigUpdatePath
       Dim TargetPath As String
       Dim SourcePath As String
 
@@ -463,22 +463,22 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
 
          sectionCount = sectionCount + 1
 
-         AddSection = myConfigSectionsSource.SectionDict(sectionName)
+         ConfigSection = myConfigSectionsSource.SectionDict(sectionName)
 
          myLog.WriteLine(vbTab & ".............................")
          myLog.WriteLine(vbTab & "Configuration Section " & sectionCount.ToString)
-         myLog.WriteLine(vbTab & vbTab & "--> Name: " & AddSection.SectionName)
-         myLog.WriteLine(vbTab & vbTab & "--> Source: " & AddSection.SourceFullPath)
-         myLog.WriteLine(vbTab & vbTab & "--> Target: " & AddSection.TargetPath)
+         myLog.WriteLine(vbTab & vbTab & "--> Name: " & ConfigSection.SectionName)
+         myLog.WriteLine(vbTab & vbTab & "--> Source: " & ConfigSection.SourceFullPath)
+         myLog.WriteLine(vbTab & vbTab & "--> Target: " & ConfigSection.TargetPath)
 
-         lblMessage.Text = "Processing Section: " & AddSection.SectionName
-         lblUpdateMessage.Text = AddSection.SourceFullPath & " -> " & AddSection.TargetPath
+         lblMessage.Text = "Processing Section: " & ConfigSection.SectionName
+         lblUpdateMessage.Text = ConfigSection.SourceFullPath & " -> " & ConfigSection.TargetPath
          myForms.ProgressBarUpdate(pBar)
 
-         TargetPath = Trim(AddSection.TargetPath)
+         TargetPath = Trim(ConfigSection.TargetPath)
          ' A section with a blank target is logged and skipped.
          If TargetPath.Length > 0 Then
-            SourcePath = Trim(AddSection.SourceFullPath)
+            SourcePath = Trim(ConfigSection.SourceFullPath)
             '****sometimes source files are folders 
             fileFolder = fileLib.IsFileOrFolder(SourcePath)
 
@@ -497,14 +497,14 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
                         End If
                         IO.File.Copy(SourcePath, TargetPath, True)
                         returnValue = returnValue + 1
-                        fileCopy = fileCopy + 1
+                        filesCopied = filesCopied + 1
                         myLog.WriteLine(vbTab & vbTab & vbTab & "---> Target does not exist, file copied")
                      Catch ex As Exception
                         myLog.WriteError(ex.Message, "", "")
                      End Try
                   Else
                      ' File exists
-                     If AddSection.Overwrite Then
+                     If ConfigSection.Overwrite Then
                         myLog.WriteLine(vbTab & vbTab & vbTab & "---> Target exists, Overwrite = True")
                         myLog.WriteLine(vbTab & vbTab & vbTab & "---> Source and Target file modification dates used for date comparison")
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Target file last update date:" & System.IO.File.GetLastWriteTime(TargetPath).ToString)
@@ -514,7 +514,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
                            Try
                               System.IO.File.Copy(SourcePath, TargetPath, True)
                               returnValue = returnValue + 1
-                              fileCopy = fileCopy + 1
+                              filesCopied = filesCopied + 1
                               myLog.WriteLine(vbTab & vbTab & vbTab & "---> Date comparison = True, file copied")
                            Catch ex As Exception
                               myLog.WriteError(ex.Message, "", "")
@@ -533,21 +533,21 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
                   myLog.WriteLine(vbTab & vbTab & vbTab & "---> Source is a folder")
                   ' DeleteFolder only empties the folder of files; fileLib.DeleteFolders is then
                   ' called on the same path.
-                  If AddSection.ClearFirst Then
+                  If ConfigSection.ClearFirst Then
                      myLog.WriteLine(vbTab & vbTab & vbTab & "---> Removing existing files from folder, ClearFirst = True")
                      DeleteFolder(TargetPath)
                      fileLib.DeleteFolders(TargetPath, Nothing)
                   End If
                   ' With UseNewerThanDate False, the date check compares file against file and the
                   ' NewerThan value is not consulted.
-                  fileCopy = CopyFolder(inPath:=SourcePath,
+                  filesCopied = CopyFolder(inPath:=SourcePath,
                                         outPath:=TargetPath,
                                         NewerThan:=myIniParams.LastUpdateInstalled,
                                         UseNewerThanDate:=False,
-                                        Overwrite:=AddSection.Overwrite,
+                                        Overwrite:=ConfigSection.Overwrite,
                                         lblMessageUpdate:=Nothing)
 
-                  returnValue = returnValue + Math.Abs(fileCopy)
+                  returnValue = returnValue + Math.Abs(filesCopied)
 
                ' A source that is neither a file nor a folder, such as a missing path, leaves the
                ' target untouched.
@@ -560,7 +560,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
          End If
 
          myLog.WriteLine("")
-         myLog.WriteLine(vbTab & "Files copied: " & fileCopy.ToString)
+         myLog.WriteLine(vbTab & "Files copied: " & filesCopied.ToString)
          myLog.WriteLine("")
          myLog.WriteLine("")
 
@@ -584,7 +584,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
       Dim fileLib As clsFilesAndFolders
       Dim fileFolder As clsFilesAndFolders.FileFolderType
       Dim ConfigIni As ConfigurationSectionData
-      Dim AddSection As ConfigUpdatePath
+      Dim ConfigSection As ConfigUpdatePath
       Dim sectionName As String
       Dim sectionCount As Integer
 
@@ -605,13 +605,13 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
 
       Try
          For Each sectionName In ConfigIni.SectionNames
-            AddSection = ConfigIni.SectionDict(sectionName)
+            ConfigSection = ConfigIni.SectionDict(sectionName)
             sectionCount = sectionCount + 1
             pBar.Value = sectionCount
-            lblMessage.Text = AddSection.TargetPath
+            lblMessage.Text = ConfigSection.TargetPath
             Application.DoEvents()
 
-            TargetPath = Trim(AddSection.TargetPath)
+            TargetPath = Trim(ConfigSection.TargetPath)
             fileFolder = fileLib.IsFileOrFolder(TargetPath)
 
             Select Case True
@@ -1517,7 +1517,7 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
       Dim copyFilename As String
       Dim updateFile As Boolean
       Dim copyCount As Integer = 0
-      Dim numFiles As Integer
+      Dim upperBound As Integer
       Dim lowerBound As Integer
       Dim i As Integer
       Dim addMessage As Boolean = Not IsNothing(lblMessageUpdate)
@@ -1547,11 +1547,11 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
          inFoldernames = Directory.GetDirectories(inPath)
 
          lowerBound = LBound(inFilenames)
-         numFiles = UBound(inFilenames)
+         upperBound = UBound(inFilenames)
 
          myLog.WriteLine("")
          myLog.WriteLine(vbTab & vbTab & vbTab & "--> Copying Files")
-         For number = lowerBound To numFiles
+         For number = lowerBound To upperBound
             i = 0
             filename = GetFolderFromPath(inFilenames(number))
             copyFilename = Path.Combine(outPath, filename)

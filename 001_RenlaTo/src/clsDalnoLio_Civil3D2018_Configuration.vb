@@ -236,7 +236,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
         ' without the trailing slash would get a backslash inserted into the URL.
         Dim ftpFile As String = IO.Path.Combine(myDownloadData.ftpPath, FTP_DATE_FILE)
         Dim updateDate As Date
-        Dim zipStr As String
+        Dim strLatestUpdate As String
 
         Try
             ' The old temp copy is deleted first, so a failed download cannot leave a stale date
@@ -251,12 +251,12 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
             Dim sr As IO.StreamReader = New IO.StreamReader(myLatestUpdateFile)
 
-            zipStr = sr.ReadLine()
+            strLatestUpdate = sr.ReadLine()
 
             Try
                 ' Only the first line is used. It must parse as a date in the current culture, or
                 ' the result is DATE_MIN.
-                updateDate = CDate(zipStr)
+                updateDate = CDate(strLatestUpdate)
             Catch
                 updateDate = CDate(DATE_MIN)
             End Try
@@ -273,7 +273,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
     Public Function GetLastestUpdateOnServer() As Date
         Dim updateDate As Date
-        Dim zipStr As String
+        Dim strLatestUpdate As String
 
         If Not LatestServerUpdateFileExists Then
             Return CDate(DATE_MIN)
@@ -281,10 +281,10 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
         Dim sr As IO.StreamReader = New IO.StreamReader(myLatestUpdateFileServer)
 
-        zipStr = sr.ReadLine()
+        strLatestUpdate = sr.ReadLine()
 
         Try
-            updateDate = CDate(zipStr)
+            updateDate = CDate(strLatestUpdate)
         Catch
             updateDate = CDate(DATE_MIN)
         End Try
@@ -479,7 +479,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                                ByVal lblUpdateMessage As Label) As Integer
         Dim fileFolderCount As Integer = 0
         Dim iOverallCount As Integer = 0
-        Dim filesCopied As Boolean
+        Dim fileIsNewer As Boolean
 
         Dim sectionCounter As Integer = 0
 
@@ -488,10 +488,10 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
         myLog.WriteLine("Copying Updates")
         myLog.WriteLine("")
 
-        Dim clsFileFolder As New clsFilesAndFolders
+        Dim myFiles As New clsFilesAndFolders
 
         For Each sectionName As String In myConfigSectionsSource.SectionNames
-            Dim filefoldertype As clsFilesAndFolders.FileFolderType
+            Dim fileFolder As clsFilesAndFolders.FileFolderType
             Dim sourcePathName As String
             Dim targetPathName As String
             Dim targetFolder As String
@@ -527,10 +527,10 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
             If targetFolder.Length > 0 Then
                 sourcePathName = Trim(ConfigSection.SourceFullPath)
 
-                filefoldertype = clsFileFolder.IsFileOrFolder(sourcePathName)
+                fileFolder = myFiles.IsFileOrFolder(sourcePathName)
 
                 Select Case True
-                    Case filefoldertype = clsFilesAndFolders.FileFolderType.IsFile
+                    Case fileFolder = clsFilesAndFolders.FileFolderType.IsFile
 
                         lblUpdateMessage.Text = targetFolder
 
@@ -549,10 +549,10 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                                 myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Target file last update date:" + IO.File.GetLastWriteTime(targetFolder).ToString)
                                 myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" + IO.File.GetLastWriteTime(sourcePathName).ToString)
 
-                                filesCopied = (IsDateNewer(IO.File.GetLastWriteTime(targetFolder), _
+                                fileIsNewer = (IsDateNewer(IO.File.GetLastWriteTime(targetFolder), _
                                                            IO.File.GetLastWriteTime(sourcePathName)))
 
-                                If filesCopied Then
+                                If fileIsNewer Then
 
                                     ' Like the copy in the branch below, a failed copy is logged
                                     ' and the loop moves on to the next section.
@@ -601,7 +601,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
                         End If
 
-                    Case filefoldertype = clsFilesAndFolders.FileFolderType.IsFolder
+                    Case fileFolder = clsFilesAndFolders.FileFolderType.IsFolder
 
                         myLog.WriteLine(vbTab & vbTab & vbTab & "---> Source is a folder")
 
@@ -649,8 +649,8 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
         Dim ConfigSectionsRemove As ConfigurationSectionData
 
         Dim targetPathName As String
-        Dim clsFileFolder As clsFilesAndFolders
-        Dim filefoldertype As clsFilesAndFolders.FileFolderType
+        Dim myFiles As clsFilesAndFolders
+        Dim fileFolder As clsFilesAndFolders.FileFolderType
 
         Dim ConfigSection As ConfigUpdatePath
 
@@ -664,7 +664,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
         lblMessage.Text = "Initializing 2018 Removal"
 
-        clsFileFolder = New clsFilesAndFolders
+        myFiles = New clsFilesAndFolders
         Call LoadIniParameters(IniRemove)
         ConfigSectionsRemove = LoadIniSections(IniRemove, SourcePath)
 
@@ -694,16 +694,16 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                 ' removes the Source copies instead.
                 targetPathName = Trim(ConfigSection.TargetPath)
 
-                filefoldertype = clsFileFolder.IsFileOrFolder(targetPathName)
+                fileFolder = myFiles.IsFileOrFolder(targetPathName)
 
                 Select Case True
-                    Case filefoldertype = clsFilesAndFolders.FileFolderType.IsFile
+                    Case fileFolder = clsFilesAndFolders.FileFolderType.IsFile
                         Try
                             IO.File.Delete(targetPathName)
                         Catch
                         End Try
 
-                    Case filefoldertype = clsFilesAndFolders.FileFolderType.IsFolder
+                    Case fileFolder = clsFilesAndFolders.FileFolderType.IsFolder
                         Call DeleteFolder(targetPathName)
 
                 End Select
@@ -763,8 +763,8 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
         Dim ConfigSectionsRemove As ConfigurationSectionData
 
         Dim targetPathName As String
-        Dim clsFileFolder As clsFilesAndFolders
-        Dim filefoldertype As clsFilesAndFolders.FileFolderType
+        Dim myFiles As clsFilesAndFolders
+        Dim fileFolder As clsFilesAndFolders.FileFolderType
 
         Dim sectionName As String
 
@@ -772,7 +772,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
             Return True
         End If
 
-        clsFileFolder = New clsFilesAndFolders
+        myFiles = New clsFilesAndFolders
         Call LoadIniParameters(IniRemove)
         ConfigSectionsRemove = LoadIniSections(IniRemove, SourcePath)
 
@@ -785,18 +785,18 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                 ' The source copies under SourcePath are deleted here, not the installed targets.
                 targetPathName = Trim(ConfigSectionsRemove.SectionDict.Item(sectionName).SourceFullPath)
 
-                filefoldertype = clsFileFolder.IsFileOrFolder(targetPathName)
+                fileFolder = myFiles.IsFileOrFolder(targetPathName)
 
                 Select Case True
-                    Case filefoldertype = clsFilesAndFolders.FileFolderType.IsFile
+                    Case fileFolder = clsFilesAndFolders.FileFolderType.IsFile
                         Try
                             IO.File.Delete(targetPathName)
                         Catch
                         End Try
 
-                    Case filefoldertype = clsFilesAndFolders.FileFolderType.IsFolder
+                    Case fileFolder = clsFilesAndFolders.FileFolderType.IsFolder
                         Call DeleteFolder(targetPathName)
-                        Call clsFileFolder.DeleteFoldersContainingString(targetPathName, "2018", SourcePath)
+                        Call myFiles.DeleteFoldersContainingString(targetPathName, "2018", SourcePath)
 
                 End Select
 
@@ -804,7 +804,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
             ' After the listed sections, any folder under SourcePath whose name contains "2018" is
             ' also deleted.
-            Call clsFileFolder.DeleteFoldersContainingString(SourcePath, "2018", SourcePath)
+            Call myFiles.DeleteFoldersContainingString(SourcePath, "2018", SourcePath)
 
             Return True
 
@@ -1424,7 +1424,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
         Dim arrayFiles() As String
         Dim arrayFolders() As String
 
-        Dim instance As Integer
+        Dim intIndex As Integer
 
         Dim relativeInPath As String
         Dim relativeToPath As String
@@ -1477,14 +1477,14 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
             myLog.WriteLine("")
             myLog.WriteLine(vbTab & vbTab & vbTab & "--> Copying Files")
 
-            For instance = LBound(arrayFiles) To UBound(arrayFiles)
+            For intIndex = LBound(arrayFiles) To UBound(arrayFiles)
 
                 intFilesCopied = 0
 
-                relativeInPath = GetFolderFromPath(arrayFiles(instance))
+                relativeInPath = GetFolderFromPath(arrayFiles(intIndex))
                 relativeToPath = IO.Path.Combine(outPath, relativeInPath)
 
-                myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Source File: " + arrayFiles(instance))
+                myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Source File: " + arrayFiles(intIndex))
                 myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Target File: " + relativeToPath)
 
                 ' A missing target is always copied, whatever Overwrite or the dates say.
@@ -1495,7 +1495,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                     End If
 
                     Application.DoEvents()
-                    IO.File.Copy(arrayFiles(instance), relativeToPath, True)
+                    IO.File.Copy(arrayFiles(intIndex), relativeToPath, True)
                     intFileFolderCount += 1
 
                     myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Target does not exist, file copied")
@@ -1508,22 +1508,22 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "---> Last update date in ini file used for date comparison")
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Last ini update date:" + NewerThan.ToString)
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" + _
-                                        IO.File.GetLastWriteTime(arrayFiles(instance)).ToString)
+                                        IO.File.GetLastWriteTime(arrayFiles(intIndex)).ToString)
 
 
                         blnFileCopied = IsDateNewer(NewerThan, _
-                                                    IO.File.GetLastWriteTime(arrayFiles(instance)))
+                                                    IO.File.GetLastWriteTime(arrayFiles(intIndex)))
 
 
                     Else
 
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "---> Source and Target file modification dates used for date comparison")
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Target file last update date:" + IO.File.GetLastWriteTime(relativeToPath).ToString)
-                        myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" + IO.File.GetLastWriteTime(arrayFiles(instance)).ToString)
+                        myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & vbTab & "----> Source file last update date:" + IO.File.GetLastWriteTime(arrayFiles(intIndex)).ToString)
 
 
                         blnFileCopied = IsDateNewer(IO.File.GetLastWriteTime(relativeToPath), _
-                                                IO.File.GetLastWriteTime(arrayFiles(instance)))
+                                                IO.File.GetLastWriteTime(arrayFiles(intIndex)))
 
                     End If
 
@@ -1539,7 +1539,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                         Call SetFileReadAccess(IO.Path.Combine(outPath, relativeInPath), False)
 
 
-                        IO.File.Copy(arrayFiles(instance), IO.Path.Combine(outPath, relativeInPath), True)
+                        IO.File.Copy(arrayFiles(intIndex), IO.Path.Combine(outPath, relativeInPath), True)
                         intFileFolderCount += 1
                         myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "----> Date comparison = True, file copied")
                     Else
@@ -1561,9 +1561,9 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
             myLog.WriteLine(vbTab & vbTab & vbTab & "--> Copying sub folders")
 
-            For instance = LBound(arrayFolders) To UBound(arrayFolders)
+            For intIndex = LBound(arrayFolders) To UBound(arrayFolders)
 
-                relativeInPath = GetFolderFromPath(arrayFolders(instance))
+                relativeInPath = GetFolderFromPath(arrayFolders(intIndex))
                 relativeToPath = IO.Path.Combine(outPath, relativeInPath)
 
                 myLog.WriteLine(vbTab & vbTab & vbTab & vbTab & "--> Sub folder source: " + relativeInPath)
@@ -1579,7 +1579,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
                 End If
 
                 ' The recursive call passes no label, so only the top-level folder path is shown.
-                intFilesCopied = CopyFolder(arrayFolders(instance), _
+                intFilesCopied = CopyFolder(arrayFolders(intIndex), _
                                             relativeToPath, _
                                             NewerThan, _
                                             UseNewerThanDate, _

@@ -15,11 +15,11 @@ Public Class clsFilesAndFolders
     Public Function IsFileOrFolder(ByVal pathName As String) As FileFolderType
         ' Stays IsUnknown when the path names neither an existing file nor an existing folder.
         IsFileOrFolder = FileFolderType.IsUnknown
-        If (True = System.IO.File.Exists(pathName)) Then
+        If (System.IO.File.Exists(pathName)) Then
             Return FileFolderType.IsFile
         End If
 
-        If (True = System.IO.Directory.Exists(pathName)) Then
+        If (System.IO.Directory.Exists(pathName)) Then
             Return FileFolderType.IsFolder
         End If
     End Function
@@ -63,8 +63,8 @@ Public Class clsFilesAndFolders
         CopyFolder = False
         Dim filesArray() As String
         Dim foldersArray() As String
-        Dim tVar As String
-        Dim noName As String
+        Dim outFilename As String
+        Dim outFileSpec As String
         Dim newFolderName As String
         Dim i As Integer
         Dim hasNewName As Boolean
@@ -85,41 +85,41 @@ Public Class clsFilesAndFolders
             foldersArray = System.IO.Directory.GetDirectories(inPath)
             ' An empty folder gives an empty array with UBound -1, so the loop body never runs.
             For i = LBound(filesArray) To UBound(filesArray)
-                tVar = GetFolderFromPath(filesArray(i))
-                System.IO.File.Copy(filesArray(i), System.IO.Path.Combine(outPath, tVar), True)
+                outFilename = GetFolderFromPath(filesArray(i))
+                System.IO.File.Copy(filesArray(i), System.IO.Path.Combine(outPath, outFilename), True)
                 If (MakeWritable) Then
                     ' SetAttr with vbNormal clears every attribute, not only read-only.
-                    SetFileReadOnly(System.IO.Path.Combine(outPath, tVar), False)
+                    SetFileReadOnly(System.IO.Path.Combine(outPath, outFilename), False)
                 End If
                 If (hasNewName) Then
                     ' The match and the replacement touch only the name without its extension,
                     ' so neither the folder part nor the extension is renamed.
-                    tVar = GetBaseName(filesArray(i))
-                    If (tVar.Contains(oldName)) Then
-                        tVar = System.IO.Path.Combine(outPath, GetFolderFromPath(filesArray(i)))
-                        noName = System.IO.Path.Combine(outPath, GetBaseName(filesArray(i)).Replace(oldName, newName) & GetExtension(filesArray(i)))
+                    outFilename = GetBaseName(filesArray(i))
+                    If (outFilename.Contains(oldName)) Then
+                        outFilename = System.IO.Path.Combine(outPath, GetFolderFromPath(filesArray(i)))
+                        outFileSpec = System.IO.Path.Combine(outPath, GetBaseName(filesArray(i)).Replace(oldName, newName) & GetExtension(filesArray(i)))
                         ' The file is first copied under its original name, then moved. File.Move
                         ' throws if the target name already exists, and the Catch below then ends
                         ' the whole copy with False.
-                        System.IO.File.Move(tVar, noName)
+                        System.IO.File.Move(outFilename, outFileSpec)
                     End If
                 End If
             Next
 
             For i = LBound(foldersArray) To UBound(foldersArray)
-                tVar = GetFolderFromPath(foldersArray(i))
-                noName = System.IO.Path.Combine(outPath, tVar)
+                outFilename = GetFolderFromPath(foldersArray(i))
+                outFileSpec = System.IO.Path.Combine(outPath, outFilename)
                 ' The folder is created under its template name and then moved. Directory.Move
                 ' throws if the renamed target exists.
-                System.IO.Directory.CreateDirectory(noName)
-                If (hasNewName AndAlso tVar.Contains(oldName)) Then
-                    tVar = tVar.Replace(oldName, newName)
-                    newFolderName = System.IO.Path.Combine(outPath, tVar)
-                    System.IO.Directory.Move(noName, newFolderName)
+                System.IO.Directory.CreateDirectory(outFileSpec)
+                If (hasNewName AndAlso outFilename.Contains(oldName)) Then
+                    outFilename = outFilename.Replace(oldName, newName)
+                    newFolderName = System.IO.Path.Combine(outPath, outFilename)
+                    System.IO.Directory.Move(outFileSpec, newFolderName)
                 End If
-                ' tVar holds the renamed name here, so the contents go into the renamed folder.
+                ' outFilename holds the renamed name here, so the contents go into the renamed folder.
                 ' A failed nested copy ends this level with False as well.
-                If Not CopyFolder(foldersArray(i), System.IO.Path.Combine(outPath, tVar), oldName, newName, MakeWritable) Then Exit Function
+                If Not CopyFolder(foldersArray(i), System.IO.Path.Combine(outPath, outFilename), oldName, newName, MakeWritable) Then Exit Function
             Next
             CopyFolder = True
             Exit Function
@@ -135,7 +135,7 @@ Public Class clsFilesAndFolders
         CopyFolder = False
         Dim filesArray() As String
         Dim foldersArray() As String
-        Dim tVar As String
+        Dim outFilename As String
         Dim i As Integer
         Try
             If (Not System.IO.Directory.Exists(inPath)) Then
@@ -150,14 +150,14 @@ Public Class clsFilesAndFolders
             filesArray = System.IO.Directory.GetFiles(inPath)
             foldersArray = System.IO.Directory.GetDirectories(inPath)
             For i = LBound(filesArray) To UBound(filesArray)
-                tVar = GetFolderFromPath(filesArray(i))
-                System.IO.File.Copy(filesArray(i), System.IO.Path.Combine(outPath, tVar), True)
+                outFilename = GetFolderFromPath(filesArray(i))
+                System.IO.File.Copy(filesArray(i), System.IO.Path.Combine(outPath, outFilename), True)
             Next
 
             For i = LBound(foldersArray) To UBound(foldersArray)
-                tVar = GetFolderFromPath(foldersArray(i))
-                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(outPath, tVar))
-                If Not CopyFolder(foldersArray(i), System.IO.Path.Combine(outPath, tVar)) Then Exit Function
+                outFilename = GetFolderFromPath(foldersArray(i))
+                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(outPath, outFilename))
+                If Not CopyFolder(foldersArray(i), System.IO.Path.Combine(outPath, outFilename)) Then Exit Function
             Next
             CopyFolder = True
         Catch ex As Exception
@@ -271,7 +271,7 @@ Public Class clsFilesAndFolders
                 folderArray = folderList.ToArray
                 For i = UBound(folderArray) To LBound(folderArray) Step -1
                     If (System.IO.Directory.Exists(folderArray(i))) Then
-                        If (0 = startPathLen) Then
+                        If (startPathLen = 0) Then
                             If (InStr(folderArray(i), SearchString, CompareMethod.Text) > 0) Then
                                 hasString = True
                             Else
@@ -282,7 +282,7 @@ Public Class clsFilesAndFolders
                             ' searched. Example: prefix "C:\Apps" (7 chars), search "App", folder
                             ' "C:\Apps\Data": the search starts at char 8 on "\Data", so nothing
                             ' matches.
-                            If (0 = StrComp(Strings.Left(folderArray(i), startPathLen), StartParentPath, CompareMethod.Text)) Then
+                            If (StrComp(Strings.Left(folderArray(i), startPathLen), StartParentPath, CompareMethod.Text) = 0) Then
                                 If (InStr(startPathLen + 1, folderArray(i), SearchString, CompareMethod.Text) > 0) Then
                                     hasString = True
                                 Else
@@ -414,8 +414,8 @@ Public Class clsFilesAndFolders
     Public Function GetFolderFromPath(ByVal inPath As String) As String
         GetFolderFromPath = ""
         Try
-            Dim tVar() As String = inPath.Split("\"c)
-            GetFolderFromPath = tVar(UBound(tVar))
+            Dim strArr() As String = inPath.Split("\"c)
+            GetFolderFromPath = strArr(UBound(strArr))
         Catch ex As Exception
         End Try
     End Function
@@ -443,19 +443,19 @@ Public Class clsFilesAndFolders
 
         ' Example: "C:\a\b" splits into "C:", "a", "b". The loop then creates "C:\a" and then
         ' "C:\a\b".
-        Dim tVar() As String = Split(inPath, "\")
+        Dim strArr() As String = Split(inPath, "\")
         Dim i As Integer
-        Dim i1 As Integer
-        Dim i2 As Integer
-        Dim think As String
+        Dim LowBound As Integer
+        Dim UpBound As Integer
+        Dim outPath As String
 
-        i1 = LBound(tVar) + 1
-        i2 = UBound(tVar)
-        think = tVar(i1 - 1)
-        For i = i1 To i2
-            think = think & "\" & tVar(i)
-            If (Not System.IO.Directory.Exists(think)) Then
-                System.IO.Directory.CreateDirectory(think)
+        LowBound = LBound(strArr) + 1
+        UpBound = UBound(strArr)
+        outPath = strArr(LowBound - 1)
+        For i = LowBound To UpBound
+            outPath = outPath & "\" & strArr(i)
+            If (Not System.IO.Directory.Exists(outPath)) Then
+                System.IO.Directory.CreateDirectory(outPath)
             End If
         Next
         ' The result is the folder's final existence, not the outcome of each step.

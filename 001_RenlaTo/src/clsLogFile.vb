@@ -92,17 +92,17 @@ Public Class clsLogFile
         Try
             If Len(fileName) = 0 Then
                 'Get the directory for temp files to open log file
-                Dim str1 As String
-                Dim str2 As String
+                Dim strDate As String
+                Dim strTime As String
                 ' The date is written as month/day/year whatever the culture. A date with month 3
                 ' and day 7 becomes yyyy-03-07.
-                Dim lArray() As String = Split(Now.ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture), "/")
-                If Len(lArray(0)) = 1 Then lArray(0) = "0" & lArray(0)
-                If Len(lArray(1)) = 1 Then lArray(1) = "0" & lArray(1)
-                str1 = lArray(2) & "-" & lArray(0) & "-" & lArray(1)
+                Dim theDate() As String = Split(Now.ToString("M/d/yyyy", Globalization.CultureInfo.InvariantCulture), "/")
+                If Len(theDate(0)) = 1 Then theDate(0) = "0" & theDate(0)
+                If Len(theDate(1)) = 1 Then theDate(1) = "0" & theDate(1)
+                strDate = theDate(2) & "-" & theDate(0) & "-" & theDate(1)
                 ' ':' is not allowed in Windows file names, so "2:05:09 PM" becomes "2^05^09 PM".
-                str2 = Replace(Now.ToLongTimeString, ":", "^")
-                mvarFileName = Environment.GetEnvironmentVariable("TEMP") & "\" & My.Application.Info.Title & "_" & str1 & "_" & str2 & ".log"
+                strTime = Replace(Now.ToLongTimeString, ":", "^")
+                mvarFileName = Environment.GetEnvironmentVariable("TEMP") & "\" & My.Application.Info.Title & "_" & strDate & "_" & strTime & ".log"
             Else
                 mvarFileName = fileName
             End If
