@@ -151,7 +151,6 @@ Public Class clsLogFile
     ''' and False is returned.
     ''' </summary>
     Public Function WriteHeader() As Boolean
-        Dim str As String = My.Application.Info.Version.ToString
         WriteHeader = False
         Try
             tsOut.WriteLine("!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!!")

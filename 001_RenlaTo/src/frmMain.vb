@@ -24,8 +24,7 @@ Public Class frmMain
         btnExit.Visible = False
         btnUninstall.Visible = False
         lblMessage.Text = ""
-        Dim s As String = " - Version: " & My.Application.Info.Version.ToString
-        Me.Text = Me.Text & s
+        Me.Text = Me.Text & " - Version: " & My.Application.Info.Version.ToString
 
         LoadDefaults()
 

@@ -85,7 +85,7 @@ Public Class clsDalnoLio_Civil3D
     ''' </summary>
     Public Function IsCivil3DRunning() As Boolean
         Try
-            Return IIf(Process.GetProcessesByName(ACAD_EXE_NAME).Length > 0, True, False)
+            Return Process.GetProcessesByName(ACAD_EXE_NAME).Length > 0
         Catch
             Return False
         End Try
@@ -93,7 +93,7 @@ Public Class clsDalnoLio_Civil3D
 
     Public Function IsSSARunning() As Boolean
         Try
-            Return IIf(Process.GetProcessesByName(SSA_EXE_NAME).Length > 0, True, False)
+            Return Process.GetProcessesByName(SSA_EXE_NAME).Length > 0
         Catch
             Return False
         End Try

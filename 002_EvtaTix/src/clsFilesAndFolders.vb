@@ -460,7 +460,7 @@ Public Class clsFilesAndFolders
     Public Function IsFolderReadOnly(ByVal Foldername As String) As Boolean
         Dim dirInfo As DirectoryInfo = New DirectoryInfo(Foldername)
         ' Only the ReadOnly bit is tested.
-        Return (CInt(dirInfo.Attributes) And FileAttributes.ReadOnly) > 0
+        Return (dirInfo.Attributes And FileAttributes.ReadOnly) > 0
     End Function
 
 #Region "IDisposable Support"

@@ -87,7 +87,6 @@ Public Class clsLogFile
     ''' Title_date_time.log.
     ''' </summary>
     Friend Function OpenFile_ForWrite(Optional ByVal fileName As String = "") As Boolean
-        Dim strFilename As String
         Dim strDate As String
         Dim strTime As String
         Dim theDate() As String
@@ -157,7 +156,6 @@ Public Class clsLogFile
     ''' returned.
     ''' </summary>
     Public Function WriteHeader() As Boolean
-        Dim strAppVersion As String = My.Application.Info.Version.ToString
         WriteHeader = False
 
         Try

@@ -50,7 +50,6 @@ Module modMain
         myDialogs = New clsFormDialogs()
         'Start Progress Dialog
         Dim splash As New frmSplash
-        Dim splashDialogs As New clsFormDialogs
         With splash
             Call myDialogs.ProgressBarSetup(.pBar, 1, 5, 1, .lblMessage, "Initializing Connection")
             .Show()
@@ -113,8 +112,7 @@ Module modMain
             If cmdOptions.CommandSwitchesUsed _
                 AndAlso (Not cmdOptions.isAdmin And Not cmdOptions.isAdvanced) AndAlso Not cmdOptions.RequiredVersion Then
                 splash.Dispose()
-                Dim msg As String = "-Version command switch required"
-                Return msg
+                Return "-Version command switch required"
             End If
             Call myDialogs.ProgressBarUpdate(splash.pBar, Nothing, "")
             Dim my3DObj As clsDalnoLio_Civil3D = New clsDalnoLio_Civil3D
@@ -279,7 +277,6 @@ Module modMain
         Dim installed As Boolean
         Dim bundleInstalled As Boolean
         If for2018 Then
-            Dim updateDate As DateTime = my2018Config.LatestUpdateAvailable
             installed = my2018Config.IsCivil3DInstalled()
             bundleInstalled = my2018Config.IsBundleInstalled()
             If asLocal Then
@@ -290,7 +287,6 @@ Module modMain
             myData2018.isUpToDate = StrComp(my2018Config.LatestUpdateAvailable.ToShortDateString, my2018Config.LastUpdateInstalled.ToShortDateString, vbTextCompare) = 0
             isUpToDate = myData2018.isUpToDate
         Else
-            Dim updateDate As DateTime = my2016Config.LatestUpdateAvailable
             installed = my2016Config.IsCivil3DInstalled()
             bundleInstalled = my2016Config.IsBundleInstalled()
             If asLocal Then
@@ -389,7 +385,7 @@ Module modMain
     ''' </summary>
     Public Function IsDownloaderRunning() As Boolean
         Try
-            Return IIf(System.Diagnostics.Process.GetProcessesByName(DOWNLOADER_EXE_NAME).Count.ToString > 1, True, False)
+            Return System.Diagnostics.Process.GetProcessesByName(DOWNLOADER_EXE_NAME).Count > 1
         Catch
             Return False
         End Try
