@@ -701,11 +701,11 @@ Public Class clsDalnoLio_Civil3D2016_Configuration : Implements IDisposable
 
                Case fileFolder = clsFilesAndFolders.FileFolderType.IsFolder
                   DeleteFolder(TargetPath)
-                  fileLib.DeleteFoldersContainingString(TargetPath, "2016", SourcePath)
+                  fileLib.DeleteFoldersContainingString(TargetPath, BUNDLE_VERSION.ToString, SourcePath)
             End Select
 
          Next
-         fileLib.DeleteFoldersContainingString(SourcePath, "2016", SourcePath)
+         fileLib.DeleteFoldersContainingString(SourcePath, BUNDLE_VERSION.ToString, SourcePath)
 
          Return True
       Catch ex As Exception

@@ -796,7 +796,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
                     Case fileFolder = clsFilesAndFolders.FileFolderType.IsFolder
                         Call DeleteFolder(targetPathName)
-                        Call myFiles.DeleteFoldersContainingString(targetPathName, "2018", SourcePath)
+                        Call myFiles.DeleteFoldersContainingString(targetPathName, BUNDLE_VERSION.ToString, SourcePath)
 
                 End Select
 
@@ -804,7 +804,7 @@ Public Class clsDalnoLio_Civil3D2018_Configuration : Implements IDisposable
 
             ' After the listed sections, any folder under SourcePath whose name contains "2018" is
             ' also deleted.
-            Call myFiles.DeleteFoldersContainingString(SourcePath, "2018", SourcePath)
+            Call myFiles.DeleteFoldersContainingString(SourcePath, BUNDLE_VERSION.ToString, SourcePath)
 
             Return True
 

@@ -656,13 +656,13 @@ Public Class clsDalnoLio_Civil3D2016_Configuration
 
                     Case fileFolder = clsFilesAndFolders.FileFolderType.IsFolder
                         DeleteFolder(trgPathFull)
-                        fandf.DeleteFoldersContainingString(trgPathFull, "2016", SourcePath)
+                        fandf.DeleteFoldersContainingString(trgPathFull, BUNDLE_VERSION.ToString, SourcePath)
 
                 End Select
 
             Next
 
-            fandf.DeleteFoldersContainingString(SourcePath, "2016", SourcePath)
+            fandf.DeleteFoldersContainingString(SourcePath, BUNDLE_VERSION.ToString, SourcePath)
 
             UpdatesRemove = True
         Catch ex As Exception

@@ -581,13 +581,12 @@ Public Class clsDalnoLio_Civil3D2018_Configuration
                         End Try
                     Case vFileOrFolder = clsFilesAndFolders.FileFolderType.IsFolder
                         DeleteFolder(vSourceFullPath)
-                        ' The literal "2018" equals BUNDLE_VERSION.
-                        myFiles.DeleteFoldersContainingString(vSourceFullPath, "2018", SourcePath)
+                        myFiles.DeleteFoldersContainingString(vSourceFullPath, BUNDLE_VERSION.ToString, SourcePath)
                 End Select
             Next
 
             'delete empty folders containing 2018 from target folder
-            myFiles.DeleteFoldersContainingString(SourcePath, "2018", SourcePath)
+            myFiles.DeleteFoldersContainingString(SourcePath, BUNDLE_VERSION.ToString, SourcePath)
 
             Return True
         Catch ex As Exception

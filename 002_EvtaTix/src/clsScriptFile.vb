@@ -47,7 +47,7 @@ Public Class clsScriptFile
             mySW.WriteLine("rmdir /S /Q " & Chr(34) & Pathname & Chr(34))
             mySW.WriteLine("mkdir " & Chr(34) & Pathname & Chr(34))
             ' Only the top-level files of the download folder are copied; subfolders are left out.
-            For Each strFile As String In System.IO.Directory.GetFiles("C:\DalnoLio\Downloads\C3D Apps\Apps")
+            For Each strFile As String In System.IO.Directory.GetFiles(APP_UNZIP_PATH)
                 strFilename = System.IO.Path.GetFileName(strFile)
                 strPath = System.IO.Path.Combine(Pathname, strFilename)
                 mySW.WriteLine("copy " & Chr(34) & strFile & Chr(34) & " " & Chr(34) & strPath & Chr(34))

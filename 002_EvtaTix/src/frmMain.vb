@@ -63,7 +63,7 @@ Public Class frmMain
 
             ' 01/01/1900 marks a date that was never recorded and is shown as --/--/----. Day and
             ' month are equal, so culture order does not change the parse.
-            If my2018Config.LatestUpdateAvailable = CDate("01/01/1900") Then
+            If my2018Config.LatestUpdateAvailable = CDate(clsDalnoLio_Civil3D2018_Configuration.DATE_MIN) Then
                 stringUpdateAvailable = "Date of latest update: " & "--/--/----"
             Else
                 stringUpdateAvailable = "Date of latest update: " & my2018Config.LatestUpdateAvailable.ToShortDateString
@@ -72,13 +72,13 @@ Public Class frmMain
 
             ' Local shows the last installed update, while Server shows the last downloaded one.
             If radLocal.Checked Then
-                If my2018Config.LastUpdateInstalled = CDate("01/01/1900") Then
+                If my2018Config.LastUpdateInstalled = CDate(clsDalnoLio_Civil3D2018_Configuration.DATE_MIN) Then
                     stringUpdateInstall = "Date of last installed update: " & "--/--/----"
                 Else
                     stringUpdateInstall = "Date of last installed update: " & my2018Config.LastUpdateInstalled.ToShortDateString
                 End If
             Else
-                If my2018Config.LatestUpdateServer = CDate("01/01/1900") Then
+                If my2018Config.LatestUpdateServer = CDate(clsDalnoLio_Civil3D2018_Configuration.DATE_MIN) Then
                     stringUpdateInstall = "Date of last downloaded update: " & "--/--/----"
                 Else
                     stringUpdateInstall = "Date of last downloaded update: " & my2018Config.LatestUpdateServer.ToShortDateString
@@ -96,7 +96,7 @@ Public Class frmMain
             txtDownloadPath.Text = myData2016.ftpPath
             ckAutoUpdate.Checked = myData2016.AutoUpdate
 
-            If my2016Config.LatestUpdateAvailable = CDate("01/01/1900") Then
+            If my2016Config.LatestUpdateAvailable = CDate(clsDalnoLio_Civil3D2016_Configuration.DATE_MIN) Then
                 stringUpdateAvailable = "Date of latest update: " & "--/--/----"
             Else
                 stringUpdateAvailable = "Date of latest update: " & my2016Config.LatestUpdateAvailable.ToShortDateString
@@ -104,13 +104,13 @@ Public Class frmMain
 
 
             If radLocal.Checked Then
-                If my2016Config.LastUpdateInstalled = CDate("01/01/1900") Then
+                If my2016Config.LastUpdateInstalled = CDate(clsDalnoLio_Civil3D2016_Configuration.DATE_MIN) Then
                     stringUpdateInstall = "Date of last installed update: " & "--/--/----"
                 Else
                     stringUpdateInstall = "Date of last installed update: " & my2016Config.LastUpdateInstalled.ToShortDateString
                 End If
             Else
-                If my2016Config.LatestUpdateServer = CDate("01/01/1900") Then
+                If my2016Config.LatestUpdateServer = CDate(clsDalnoLio_Civil3D2016_Configuration.DATE_MIN) Then
                     stringUpdateInstall = "Date of last downloaded update: " & "--/--/----"
                 Else
                     stringUpdateInstall = "Date of last downloaded update: " & my2016Config.LatestUpdateServer.ToShortDateString

@@ -83,7 +83,7 @@ Module modFTP
                     ftpItems = myWeb.GetFTPDirectoryList(ftpPath, "", "", ".zip")
                     For Each myItem As String In ftpItems
                         ftpFileName = myItem
-                        If InStr(ftpFileName, "wisdotapps.zip", CompareMethod.Text) > 0 Then
+                        If InStr(ftpFileName, APP_ZIP_ID, CompareMethod.Text) > 0 Then
                             zipLists.appZipList.Add(IO.Path.Combine(ftpPath, ftpFileName))
 
                         ElseIf for2018 Then
@@ -104,10 +104,10 @@ Module modFTP
         Else
             If for2018 Then
                 zipLists.stndZipList.Add(myData2018.zipFilename)
-                zipLists.appZipList.Add(IO.Path.Combine(myData2018.ftpPath, "wisdotapps.zip"))
+                zipLists.appZipList.Add(IO.Path.Combine(myData2018.ftpPath, APP_ZIP_ID))
             Else
                 zipLists.stndZipList.Add(myData2016.zipFilename)
-                zipLists.appZipList.Add(IO.Path.Combine(myData2016.ftpPath, "wisdotapps.zip"))
+                zipLists.appZipList.Add(IO.Path.Combine(myData2016.ftpPath, APP_ZIP_ID))
             End If
         End If
 
@@ -153,7 +153,7 @@ Module modFTP
                 End Select
 
                 .regFilename = System.IO.Path.Combine(.ExtractPath, "DalnoLio_C3D_2018_Install.reg")
-                .regFileRun = System.IO.Path.Combine("C:\DalnoLio\Stnd\Apps", "DalnoLio_C3D_2018_Install.reg")
+                .regFileRun = System.IO.Path.Combine(clsDalnoLio_Civil3D2018_Configuration.DALNOLIO_APP_PATH, "DalnoLio_C3D_2018_Install.reg")
                 zipFilename = .zipFilename
                 unZipPath = .ExtractPath
                 skipExtract = .skipExtract
@@ -174,7 +174,7 @@ Module modFTP
                 End Select
 
                 .regFilename = System.IO.Path.Combine(.ExtractPath, "DalnoLio_C3D_2016_Install.reg")
-                .regFileRun = System.IO.Path.Combine("C:\DalnoLio\Stnd\Apps", "DalnoLio_C3D_2016_Install.reg")
+                .regFileRun = System.IO.Path.Combine(clsDalnoLio_Civil3D2016_Configuration.DALNOLIO_APP_PATH, "DalnoLio_C3D_2016_Install.reg")
                 zipFilename = .zipFilename
                 unZipPath = .ExtractPath
                 skipExtract = .skipExtract
@@ -367,7 +367,7 @@ Module modFTP
 
         If zipLists.appZipList.Count > 0 Then
             zipAppsFilename = zipLists.appZipFile
-            unZipAppsPath = "C:\DalnoLio\Downloads\C3D Apps"
+            unZipAppsPath = APP_EXTRACT_PATH
             appsDestinationFilename = IO.Path.Combine(unZipAppsPath, IO.Path.GetFileName(zipAppsFilename))
         End If
 

@@ -45,7 +45,7 @@ Module modScripts
                         reg2018Run = .regFileRun
                     End With
                 End If
-                dlAppPath = "C:\DalnoLio\Stnd\Apps"
+                dlAppPath = clsDalnoLio_Civil3D2018_Configuration.DALNOLIO_APP_PATH
                 ' When every selected version already has a waiting update, the existing script is
                 ' reused and not rebuilt. With both selected, one waiting version is not enough to
                 ' skip the rebuild.
@@ -57,7 +57,7 @@ Module modScripts
                         reg2018Run = .regFileRun
                     End With
                 End If
-                dlAppPath = "C:\DalnoLio\Stnd\Apps"
+                dlAppPath = clsDalnoLio_Civil3D2018_Configuration.DALNOLIO_APP_PATH
                 allWaiting = myData2018.UpdateWaiting
             Case Else
                 If cmdOptions.updateRegistry Then
@@ -66,7 +66,7 @@ Module modScripts
                         reg2016Run = .regFileRun
                     End With
                 End If
-                dlAppPath = "C:\DalnoLio\Stnd\Apps"
+                dlAppPath = clsDalnoLio_Civil3D2016_Configuration.DALNOLIO_APP_PATH
                 allWaiting = myData2016.UpdateWaiting
         End Select
         If Not allWaiting Then
