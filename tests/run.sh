@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# The project's test command (run it on a display: xvfb-run -a bash tests/run.sh).
+# The project's test command (run it on a display, as the README does).
 # Builds the kernel32 stand-in and both programs, then runs the tests under Mono with the
 # stand-in preloaded and a scratch HOME and TEMP, so the saved settings of a run never touch the
 # user's.
